@@ -196,7 +196,7 @@ Module Lib_Renamed
     ''' lookup's own box first.
     ''' </summary>
     Public Sub ePutExBoxOK(ByVal MsgString As String,
-       ByVal arg1 As String, ByVal arg2 As String)
+       Optional ByVal arg1 As String = "", Optional ByVal arg2 As String = "")
 
         Beep()
 

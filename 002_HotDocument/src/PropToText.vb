@@ -77,18 +77,18 @@ Module PropToText
         '
         s = ""
         s = s & SetNonLineData("FX_Name", applicationObject.Solution.FullName)
-        s = s & SetNonLineData("FX_ProjName", applicationObject.Solution.Properties("Name").Value)
-        s = s & SetNonLineData("FX_StartupProject", applicationObject.Solution.Properties("StartupProject").Value)
+        s = s & SetNonLineData("FX_ProjName", applicationObject.Solution.Properties.Item("Name").Value)
+        s = s & SetNonLineData("FX_StartupProject", applicationObject.Solution.Properties.Item("StartupProject").Value)
         s = s & SetNonLineData("FX_ProjectsCount", applicationObject.Solution.Projects.Count)
         s = s & SetNonLineData("FX_AddInsCount", applicationObject.AddIns.Count)
         s = s & SetNonLineData("FX_ProjectItemsCount", nProject.ProjectItems.Count)
-        s = s & SetNonLineData("FX_URL", nProject.Properties("URL").Value)
-        s = s & SetNonLineData("FX_VBFileName", nProject.Properties("FileName").Value)
-        s = s & SetNonLineData("FX_OutputPath", nProject.ConfigurationManager.ActiveConfiguration.Properties("OutputPath").Value)
-        s = s & SetNonLineData("FX_OutputFileName", nProject.Properties("OutputFileName").Value)
-        s = s & SetNonLineData("FX_DefaultNamespace", nProject.Properties("DefaultNamespace").Value)
+        s = s & SetNonLineData("FX_URL", nProject.Properties.Item("URL").Value)
+        s = s & SetNonLineData("FX_VBFileName", nProject.Properties.Item("FileName").Value)
+        s = s & SetNonLineData("FX_OutputPath", nProject.ConfigurationManager.ActiveConfiguration.Properties.Item("OutputPath").Value)
+        s = s & SetNonLineData("FX_OutputFileName", nProject.Properties.Item("OutputFileName").Value)
+        s = s & SetNonLineData("FX_DefaultNamespace", nProject.Properties.Item("DefaultNamespace").Value)
         s = s & SetNonLineData("FX_ReferencesCount", nProject.Object.References.Count)
-        s = s & SetNonLineData("FX_DefineConstants", nProject.ConfigurationManager.ActiveConfiguration.Properties("DefineConstants").Value)
+        s = s & SetNonLineData("FX_DefineConstants", nProject.ConfigurationManager.ActiveConfiguration.Properties.Item("DefineConstants").Value)
         s = s & SetNonLineData("FX_VBName", applicationObject.Name)
         s = s & SetNonLineData("FX_Version", applicationObject.Version)
         s = s & SetNonLineData("FX_IDEFullPath", applicationObject.FullName)
@@ -104,9 +104,9 @@ Module PropToText
         ' The OptionExplicit, OptionStrict and OptionCompare values are used directly as indexes 0
         ' and 1 into the text arrays. A value outside that range raises an error and the line is
         ' skipped.
-        s = s & SetNonLineData("FX_OptionExplicit", rOnOff(nProject.Properties("OptionExplicit").Value))
-        s = s & SetNonLineData("FX_OptionStrict", rOnOff(nProject.Properties("OptionStrict").Value))
-        s = s & SetNonLineData("FX_OptionCompare", rOptionCompare(nProject.Properties("OptionCompare").Value))
+        s = s & SetNonLineData("FX_OptionExplicit", rOnOff(nProject.Properties.Item("OptionExplicit").Value))
+        s = s & SetNonLineData("FX_OptionStrict", rOnOff(nProject.Properties.Item("OptionStrict").Value))
+        s = s & SetNonLineData("FX_OptionCompare", rOptionCompare(nProject.Properties.Item("OptionCompare").Value))
         Call Print(mOpenFnum, s)
         '
         s = ""

@@ -1,0 +1,56 @@
+#!/usr/bin/env bash
+# HotDocument's commands (README.md):
+#   ./run.sh test                  build everything, then run all tests
+#   ./run.sh install VB8 [CS8]     lay out the install folder and run the installer's custom action
+#   ./run.sh start SLN COMMAND     run the add-in's command in the IDE stand-in on a solution
+set -euo pipefail
+here=$(cd "$(dirname "$0")" && pwd)
+out=$here/out
+run=$out/run
+cmd=${1:-test}
+shift || true
+
+# Under Xvfb when there is no display (the add-in's forms need one).
+if [ -z "${DISPLAY:-}" ]; then
+  exec xvfb-run -a -s "-screen 0 1280x1024x24" "$0" "$cmd" "$@"
+fi
+export LD_LIBRARY_PATH="$out/lib${LD_LIBRARY_PATH:+:$LD_LIBRARY_PATH}"
+export MONO_IOMAP=all
+
+build() {
+  mkdir -p "$out/lib"
+  cc -shared -fPIC -O2 -o "$out/lib/libkernel32.so" "$here/stubs/Win32/win32.c"
+  cp "$out/lib/libkernel32.so" "$out/lib/libuser32.so"
+  dotnet build "$here/HotDocument.sln" -v q -nologo
+}
+
+# The run's Windows folder, app data folder, home (My Documents, Mono's registry) and temp folder.
+runenv() {
+  mkdir -p "$run/windir" "$run/appdata" "$run/home" "$run/tmp"
+  export windir=$run/windir APPDATA=$run/appdata HOME=$run/home TMPDIR=$run/tmp
+}
+
+case $cmd in
+  test)
+    build
+    dotnet test "$here/HotDocument.sln" --no-build -v q -nologo
+    ;;
+  install)
+    runenv
+    ins=$run/HotDocument
+    mkdir -p "$ins/Etc" "$ins/Menu" "$run/bin"
+    cp "$here"/002_HotDocument/src/bin/Debug/net48/*.dll "$ins/"
+    cp "$here/002_HotDocument/src/Etc/HotDocument.AddIn" "$ins/Etc/"
+    cp "$here/stubs/Tools/SetAddinMenu/bin/Debug/net48/SetAddinMenu.exe" "$ins/Menu/"
+    cp "$here/stubs/Tools/cacls/bin/Debug/net48/cacls.exe" "$run/bin/"
+    cp "$here"/002_HotDocument/src/Ini/* "$windir/"
+    for lang in "$@"; do
+      PATH=$run/bin:$PATH mono "$here/stubs/Tools/InstallUtil/bin/Debug/net48/InstallUtil.exe" \
+        "/Args=$ins/" "/Lang=$lang" "$here/001_InsAddFunc/src/bin/Debug/net48/InsAddFunc.dll"
+    done
+    ;;
+  *)
+    echo "usage: $0 test | install EDITION... | start SLN COMMAND" >&2
+    exit 2
+    ;;
+esac
