@@ -881,6 +881,25 @@ NextProjItem:
             aExecInfoShowStat = False
         End If
     End Sub
+    ''' <summary>
+    ''' Waits for the generator's side of the designer capture: reads the key named by ADDINEXECSTAT
+    ''' until the generator has moved it off 4, with ssleep(SleepTime) between two reads. It gives up
+    ''' once gAddInExitTime * ExitTimeUnit seconds have passed, so that a missing generator cannot
+    ''' hang the IDE. FirstSleepTime is the ssleep before the first read.
+    ''' </summary>
+    Public Sub aWaitAddIn2HotDoc(ByVal FirstSleepTime As Short, ByVal SleepTime As Short, ByVal ExitTimeUnit As Short)
+        Dim StartTime As Date
+
+        StartTime = Now
+        Call ssleep(FirstSleepTime)
+        Do While Val(iGetHdIniFile(ADDINEXECSTAT)) = 4
+            If DateDiff(DateInterval.Second, StartTime, Now) >= gAddInExitTime * ExitTimeUnit Then
+                Exit Do
+            End If
+            Call ssleep(SleepTime)
+        Loop
+    End Sub
+
     Public Function IsWebProject2005(ByVal nProject As Project) As Boolean
         Dim WebProjectType As String
         Dim Web2005VsWebServerPort As String

@@ -1112,6 +1112,33 @@ Module SourceToText
     End Function
 
     ''' <summary>
+    ''' An "#If ... Then" line whose condition is a bare True or False, in parentheses or not, comes
+    ''' back rewritten by SetPreproExpr, e.g. "#If (True) Then" as "#If True = True Then". Every other
+    ''' line comes back as it came, indentation and trailing comment included.
+    ''' </summary>
+    Private Function SetPrepro(ByVal LineData As String) As String
+        Dim sLine As String
+        Dim nIf As Integer
+        Dim nThen As Integer
+
+        sLine = GetExecLine(LineData, True)
+        If pStrArg1LCmp(S_P_IF, sLine) Or pStrArg1LTCmp(S_P_THEN, sLine) Then
+            SetPrepro = LineData
+            Exit Function
+        End If
+
+        ' The condition runs from "#If " to the first "Then" after it.
+        nIf = InStr(LineData, S_P_IF, CompareMethod.Binary)
+        nThen = InStr(nIf, LineData, S_P_THEN, CompareMethod.Binary)
+        sLine = Mid(LineData, nIf, nThen - nIf)
+        If SetPreproExpr(sLine, S_P_IF) = sLine Then
+            SetPrepro = LineData
+        Else
+            SetPrepro = Left(LineData, nIf - 1) & SetPreproExpr(sLine, S_P_IF) & " " & Mid(LineData, nThen)
+        End If
+    End Function
+
+    ''' <summary>
     ''' With StartComment, the trailing comment is always cut; otherwise it is cut only when
     ''' IsComment accepts the line.
     ''' </summary>
