@@ -49,6 +49,19 @@ case $cmd in
         "/Args=$ins/" "/Lang=$lang" "$here/001_InsAddFunc/src/bin/Debug/net48/InsAddFunc.dll"
     done
     ;;
+  start)
+    runenv
+    sln=$1 command=$2
+    shift 2
+    # The generator stand-in watches the settings file of the command's edition (HOTDOC53: HotDocV53.Ini).
+    mono "$here/stubs/HotDoc/bin/Debug/net48/HotDoc.exe" "$APPDATA/HotDocument/Ini02/HotDocV${command##*HOTDOC}.Ini" &
+    generator=$!
+    code=0
+    mono "$here/stubs/VisualStudio/bin/Debug/net48/devenv.exe" "$run/HotDocument/Etc/HotDocument.AddIn" "$sln" "$command" "$@" || code=$?
+    sleep 2
+    kill $generator 2>/dev/null || true
+    exit $code
+    ;;
   *)
     echo "usage: $0 test | install EDITION... | start SLN COMMAND" >&2
     exit 2
