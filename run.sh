@@ -32,6 +32,7 @@ runenv() {
 
 case $cmd in
   test)
+    export MONO_REGISTRY_PATH=$out/test-registry
     build
     dotnet test "$here/HotDocument.sln" --no-build -v q -nologo
     ;;

@@ -379,6 +379,8 @@ Friend Module Comment
         ' Slots 1 to MAXPRCMT hold the configured entries; index 0 is not used.
         Dim sData(MAXPRCMT) As String
 
+        ' The comment marker follows the edition of this run (SetGlobalData sets C_COMMENT).
+        msCom = Lib_Renamed.C_COMMENT + "%%  "
         Call Lib_Renamed.SetDocFixDataArr(sData, FUNCITEM_ENTRY, Lib_Renamed.IniFileTypes.VIniFileType)
         iLast = UBound(sData)
         ' Loading stops at the first empty entry. The order of the entries sets the order of the
