@@ -57,6 +57,7 @@ case $cmd in
     # The generator stand-in watches the settings file of the command's edition (HOTDOC53: HotDocV53.Ini).
     mono "$here/stubs/HotDoc/bin/Debug/net48/HotDoc.exe" "$APPDATA/HotDocument/Ini02/HotDocV${command##*HOTDOC}.Ini" &
     generator=$!
+    sleep 1
     code=0
     mono "$here/stubs/VisualStudio/bin/Debug/net48/devenv.exe" "$run/HotDocument/Etc/HotDocument.AddIn" "$sln" "$command" "$@" || code=$?
     sleep 2

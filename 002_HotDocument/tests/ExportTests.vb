@@ -101,7 +101,8 @@ Public Class ExportTests
     Public Sub DesignerCaptureWaitsForTheGeneratorAndNamesThePicture()
         Dim env = NewEnv(53, 21)
         env.SetSetting(53, "ADDINLAYOUTSTAT", "1")
-        Dim Generator = Process.Start(New ProcessStartInfo("mono", """" & Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "HotDoc.exe") & """ """ & Path.Combine(env.IniDir, "HotDocV53.Ini") & """ 60") With {.UseShellExecute = False})
+        Dim Generator = Process.Start(New ProcessStartInfo("mono", """" & Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "HotDoc.exe") & """ """ & Path.Combine(env.IniDir, "HotDocV53.Ini") & """ 60") With {.UseShellExecute = False, .RedirectStandardOutput = True})
+        Assert.StartsWith("HotDoc: watching", Generator.StandardOutput.ReadLine())
         Dim Run = IdeRun.Exec(env, "VBSample/VBSample.sln", "HOTDOC53")
         Generator.WaitForExit(10000)
 

@@ -21,6 +21,7 @@
 #include <stdlib.h>
 #include <string.h>
 #include <strings.h>
+#include <unistd.h>
 
 #define MAX_LINE 4096
 
@@ -207,10 +208,14 @@ int WritePrivateProfileStringA(char *section, char *key, char *value, char *file
         fprintf(mem, "%s=%s\n", key, value);
     }
     fclose(mem);
-    f = fopen(path, "w");
+    /* The new text goes in whole (a new file renamed over the old), so that a reader in another
+       process (the document generator) never sees half a file. */
+    snprintf(copy, sizeof copy, "%s.%d.tmp", path, (int)getpid());
+    f = fopen(copy, "w");
     if (f != NULL) {
         fwrite(out, 1, out_len, f);
         fclose(f);
+        rename(copy, path);
     }
     free(out);
     settle_input(section);
