@@ -11,7 +11,6 @@ Public Class FileCodeModelModel
     Public ReadOnly CodeElements As New ModelCollection(GetType(CodeElements))
     Public ReadOnly Parent As ProjectItemModel
     Friend ReadOnly Lines As String()
-    Friend ReadOnly Tree As SyntaxTree
     Friend ReadOnly IsVB As Boolean
 
     Public Sub New(ByVal Item As ProjectItemModel, ByVal Project As ProjectModel)
@@ -22,21 +21,13 @@ Public Class FileCodeModelModel
         Lines = System.Text.RegularExpressions.Regex.Split(Source, "\r\n|\n|\r")
         IsVB = Item.UnixPath.EndsWith(".vb", StringComparison.OrdinalIgnoreCase)
         If IsVB Then
-            Tree = VisualBasic.VisualBasicSyntaxTree.ParseText(Source)
-            Dim Root = CType(Tree.GetRoot(), VBS.CompilationUnitSyntax)
+            Dim Root = CType(VisualBasic.VisualBasicSyntaxTree.ParseText(Source).GetRoot(), VBS.CompilationUnitSyntax)
             ' Visual Basic names start with the project's root namespace.
             AddVB(Root.Members, CodeElements, Project.RootNamespace, Nothing)
         Else
-            Tree = CSharp.CSharpSyntaxTree.ParseText(Source)
-            AddCS(CType(Tree.GetRoot(), CSS.CompilationUnitSyntax).Members, CodeElements, "", Nothing)
+            AddCS(CType(CSharp.CSharpSyntaxTree.ParseText(Source).GetRoot(), CSS.CompilationUnitSyntax).Members, CodeElements, "", Nothing)
         End If
     End Sub
-
-    Public ReadOnly Property Language As String
-        Get
-            Return If(IsVB, CodeModelLanguageConstants.vsCMLanguageVB, CodeModelLanguageConstants.vsCMLanguageCSharp)
-        End Get
-    End Property
 
     Private Function NewElement(ByVal Node As SyntaxNode, ByVal Kind As vsCMElement, ByVal Name As String, ByVal ParentName As String, ByVal Into As ModelCollection) As CodeElementModel
         Dim e = New CodeElementModel(Kind, Me, Node)
@@ -183,7 +174,7 @@ Public Class FileCodeModelModel
                 e.Access = VbAccess(ps.Modifiers, vsCMAccess.vsCMAccessPublic)
                 e.Type = New CodeTypeRefModel(VbType(ps.AsClause))
                 e.IsShared = ps.Modifiers.Any(Function(m) m.Text = "Shared")
-                Dim Accessor = Function(Suffix As String)
+                Dim Accessor = Function()
                                    Dim a = New CodeElementModel(vsCMElement.vsCMElementFunction, Me, n)
                                    a.Name = ps.Identifier.Text
                                    a.FullName = e.FullName
@@ -191,8 +182,8 @@ Public Class FileCodeModelModel
                                    AddVbParameters(a, ps.ParameterList)
                                    Return a
                                End Function
-                If Not ps.Modifiers.Any(Function(m) m.Text = "WriteOnly") Then e.Getter = Accessor("get")
-                If Not ps.Modifiers.Any(Function(m) m.Text = "ReadOnly") Then e.Setter = Accessor("set")
+                If Not ps.Modifiers.Any(Function(m) m.Text = "WriteOnly") Then e.Getter = Accessor()
+                If Not ps.Modifiers.Any(Function(m) m.Text = "ReadOnly") Then e.Setter = Accessor()
             ElseIf TypeOf n Is VBS.FieldDeclarationSyntax Then
                 Dim f = CType(n, VBS.FieldDeclarationSyntax)
                 For Each d In f.Declarators
@@ -436,12 +427,10 @@ Public Class CodeTypeRefModel
     Inherits DteModel
     Public ReadOnly AsString As String
     Public ReadOnly AsFullName As String
-    Public ReadOnly Name As String
 
     Public Sub New(ByVal TypeName As String)
         MyBase.New(GetType(CodeTypeRef))
         AsString = TypeName
         AsFullName = TypeName
-        Name = TypeName
     End Sub
 End Class

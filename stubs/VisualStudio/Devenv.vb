@@ -51,7 +51,6 @@ Public Module Devenv
         Ide.AddIns.Items.Add(AddInInfo)
         Dim AddInType = Reflection.Assembly.LoadFrom(Unix(Field("Assembly"))).GetType(ClassName, True)
         Dim AddIn = CType(Activator.CreateInstance(AddInType), IDTExtensibility2)
-        AddInInfo.Object = AddIn
         IdeModel.Report("loaded " & ClassName & " from " & Field("Assembly"))
 
         ' The add-in's commands are set up when its preload value is 1; the IDE then sets it to 0.

@@ -38,7 +38,6 @@ Public Class IdeModel
             Windows.Items.Add(New WindowModel(Me, Caption, "Tool", vsWindowType.vsWindowTypeToolWindow))
         Next
         Page("TextEditor", "Basic", "TabSize", 4, "IndentSize", 4, "InsertTabs", False)
-        Page("TextEditor", "CSharp", "TabSize", 4, "IndentSize", 4, "InsertTabs", False)
         Page("TextEditor", "General", "VerticalScrollBar", True)
         Page("TextEditor", "PlainText", "TabSize", 4)
         Page("Environment", "General", "WindowMenuContainsNItems", 10, "MRUListContainsNItems", 4)
@@ -184,10 +183,6 @@ Public Class ProjectItemModel
         End Get
     End Property
 
-    Public Function FileNames(ByVal Index As Short) As String
-        Return Win(UnixPath)
-    End Function
-
     ''' <summary>Built with Roslyn from the real source of a Visual Basic or C# file.</summary>
     Public ReadOnly Property FileCodeModel As Object
         Get
@@ -236,12 +231,6 @@ Public Class DocumentModel
         End Get
     End Property
 
-    Public ReadOnly Property Name As String
-        Get
-            Return ProjectItem.Name
-        End Get
-    End Property
-
     Public Sub Close(Optional ByVal Save As vsSaveChanges = vsSaveChanges.vsSaveChangesPrompt)
         For Each w In Ide.Windows.Items.Cast(Of WindowModel).Where(Function(x) x.Document Is Me).ToList()
             w.Close()
@@ -279,12 +268,6 @@ Public Class EditPointModel
         Me.Doc = Doc
         Me.Line = Line
     End Sub
-
-    Public ReadOnly Property LineCharOffset As Integer
-        Get
-            Return 1
-        End Get
-    End Property
 
     Public ReadOnly Property LineLength As Integer
         Get
@@ -325,12 +308,6 @@ Public Class TextDocumentModel
         Me.Doc = Doc
     End Sub
 
-    Public ReadOnly Property StartPoint As Object
-        Get
-            Return New EditPointModel(Doc, 1)
-        End Get
-    End Property
-
     Public ReadOnly Property EndPoint As Object
         Get
             Return New EditPointModel(Doc, Doc.Lines.Length)
@@ -344,7 +321,6 @@ Public Class AddInModel
     Public ProgID As String
     Public Description As String
     Public Connected As Boolean
-    Public [Object] As Object
 
     Public Sub New(ByVal Name As String, ByVal ProgID As String, ByVal Description As String)
         MyBase.New(GetType(AddIn))

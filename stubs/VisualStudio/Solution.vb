@@ -91,7 +91,6 @@ Public Class ProjectModel
     Public Name As String
     Public FullName As String
     Public FileName As String
-    Public UniqueName As String
     Public ReadOnly ProjectItems As New ModelCollection(GetType(ProjectItems))
     Public ReadOnly Properties As New PropertiesModel()
     Public ConfigurationManager As ConfigurationManagerModel
@@ -115,7 +114,6 @@ Public Class ProjectModel
             FullName = Win(ProjPath.TrimEnd("/"c) & "/")
             Name = FullName
             FileName = FullName
-            UniqueName = FullName
             IsVB = True
             Properties.Add("FullPath", FullName)
             Properties.Add("FileName", FullName)
@@ -124,7 +122,6 @@ Public Class ProjectModel
             FullName = Win(ProjPath)
             FileName = FullName
             Name = Path.GetFileNameWithoutExtension(ProjPath)
-            UniqueName = Name & "\" & Path.GetFileName(ProjPath)
             IsVB = ProjPath.EndsWith(".vbproj", StringComparison.OrdinalIgnoreCase)
             ReadProjectFile(ProjPath)
         End If
@@ -187,7 +184,7 @@ Public Class ProjectModel
         For Each g In Elements(Doc, "PropertyGroup").Where(Function(x) x.Attribute("Condition") IsNot Nothing)
             Dim m = Text.RegularExpressions.Regex.Match(g.Attribute("Condition").Value, "==\s*'([^|']+)\|([^']+)'")
             If Not m.Success Then Continue For
-            Dim Config = New ConfigurationModel(m.Groups(1).Value, m.Groups(2).Value)
+            Dim Config = New ConfigurationModel(m.Groups(1).Value)
             For Each e In g.Elements()
                 Config.Properties.Add(e.Name.LocalName, e.Value)
             Next
@@ -277,7 +274,6 @@ Public Class ReferenceModel
     Public Version As String
     Public Path As String
     Public Description As String
-    Public Culture As String = ""
     Public Type As VSLangProj.prjReferenceType = VSLangProj.prjReferenceType.prjReferenceTypeAssembly
     Public BuildNumber As Integer
     Public StrongName As Boolean
@@ -311,14 +307,12 @@ End Class
 Public Class ConfigurationModel
     Inherits DteModel
     Public ConfigurationName As String
-    Public PlatformName As String
     Public ReadOnly Properties As New PropertiesModel()
     Public ReadOnly OutputGroups As New ModelCollection(GetType(OutputGroups))
 
-    Public Sub New(ByVal ConfigurationName As String, ByVal PlatformName As String)
+    Public Sub New(ByVal ConfigurationName As String)
         MyBase.New(GetType(Configuration))
         Me.ConfigurationName = ConfigurationName
-        Me.PlatformName = PlatformName
     End Sub
 End Class
 
