@@ -30,8 +30,14 @@ Public Class ExportTests
     <Fact>
     Public Sub VisualBasicExportWritesTheProjectsSourcesAndHandOverKeys()
         Dim env = NewEnv(53, 21)
-        Dim Run = IdeRun.Exec(env, "VBSample/VBSample.sln", "HOTDOC53")
+        Dim Progress As String = Nothing
+        Dim Run = IdeRun.Exec(env, "VBSample/VBSample.sln", "HOTDOC53", OnForm:=
+            Sub(f As Form)
+                If TypeOf f Is HotDocument.ExecInfo Then Progress = f.Text & "|" & CType(f, HotDocument.ExecInfo).lblExecInfo.Text
+            End Sub)
         Assert.Empty(Run.Messages)
+        ' The progress window, with its texts from the language file.
+        Assert.Equal("HotDocument|ﾄﾞｷｭﾒﾝﾄ情報を出力しています。しばらくお待ち下さい。", Progress)
 
         Assert.Equal({"Project=ClassLib\ClassLib.VBP", "Project=WebSite1\WebSite1.VBP", "Project=WinApp\WinApp.VBP"},
                      File.ReadAllLines(Path.Combine(env.Tmp, "VBSample.VBG")))
