@@ -1,4 +1,3 @@
-Imports System.Diagnostics
 Imports HotDocument
 
 Public Class LibTests

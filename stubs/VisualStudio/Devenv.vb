@@ -4,7 +4,6 @@
 ' command line, and disconnects. Its DTE is built from a real solution on disk (Solution.vb, Ide.vb)
 ' with a code model from Roslyn (CodeModel.vb), and answers only the members that the add-in calls.
 '   mono devenv.exe <file.AddIn> <solution.sln> <command> [/version:8.0] [/unsaved:<source file>]
-Imports System.Xml.Linq
 Imports EnvDTE
 Imports Extensibility
 Imports Microsoft.Win32

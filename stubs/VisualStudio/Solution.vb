@@ -1,7 +1,6 @@
 ' Part of the Visual Studio stand-in (see Devenv.vb): the solution and its projects, read from the
 ' real files on disk (.sln, .vbproj/.csproj in the MSBuild format, web site folders). Paths are
 ' handed to the add-in in the Windows form, with backslashes.
-Imports System.Xml.Linq
 Imports EnvDTE
 
 Public Module Paths

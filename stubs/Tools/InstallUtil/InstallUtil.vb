@@ -4,7 +4,6 @@
 ' host does what the Windows tool does: "/Key=Value" becomes the context parameter Key (the value as
 ' given), and each RunInstaller class of the assembly is installed, then committed.
 '   mono InstallUtil.exe /Args=<install folder>/ /Lang=VB8 InsAddFunc.dll
-Imports System.Collections
 Imports System.ComponentModel
 Imports System.Configuration.Install
 Imports System.Reflection
