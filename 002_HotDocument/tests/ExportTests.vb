@@ -162,18 +162,18 @@ Public Class ExportTests
     Public Sub ProjectDialogExportsOnlyTheChosenProjectAndCancelExportsNothing()
         Dim env = NewEnv(53)
         Dim StayedOpen As Boolean
-        Dim Step1 = 0
+        Dim Visits = 0
         IdeRun.Exec(env, "VBSample/VBSample.sln", "HOTDOC53", OnForm:=
             Sub(f As Form)
                 If Not TypeOf f Is HotDocument.SelProj Then Exit Sub
                 Dim Dialog = CType(f, HotDocument.SelProj)
-                Step1 += 1
-                If Step1 = 1 Then
+                Visits += 1
+                If Visits = 1 Then
                     ' None, then OK with nothing chosen: the dialog stays open.
                     Dialog.cmdNothing.PerformClick()
                     Dialog.cmdOK.PerformClick()
                     StayedOpen = Dialog.Visible
-                ElseIf Step1 = 2 Then
+                ElseIf Visits = 2 Then
                     Dialog.lstProject.SetSelected(Dialog.lstProject.FindString("WinApp("), True)
                     Dialog.cmdOK.PerformClick()
                 End If
