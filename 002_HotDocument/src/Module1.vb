@@ -620,7 +620,7 @@ NextProjItem:
                 Call FileClose(tBNFPaseCount)
                 Call FileClose(TmpFile)
 
-                If gPutXml = True Then XML.PrintXMLFileEnd(pStrURLtoBaseName(pStrFileBaseName(mtProject(j).FileName)) & "_DTE.xml")
+                If gPutXml = True Then XML.PrintXMLFileEnd(ProjectName & "_DTE.xml")
 
                 ssleep(gVbIniDataSleepTime)
             End With

@@ -222,7 +222,7 @@ Module zzDebug
         Dim nChildProjectItem As EnvDTE.ProjectItem
         Dim nConfig As EnvDTE.Configuration
         s = vbCrLf
-        PutLogInit(nProject.Name)
+        PutLogInit(IIf(IsWebProject2005(nProject), pStrURLtoBaseName(nProject.Name), nProject.Name))
         ' Errors from here on do not stop the dump, so a section that fails leaves the later
         ' sections to run.
         On Error Resume Next

@@ -100,6 +100,9 @@ Public Class ExportTests
         Assert.Equal("11", Form.SelectSingleNode("CodeElement/CodeFunctions/CodeFunction[@Name='btnHello_Click']/StartLine").InnerText)
         Assert.Equal({"sender", "e"}, Form.SelectNodes("CodeElement/CodeFunctions/CodeFunction/FunctionParameters/FunctionParameter").Cast(Of XmlElement).Select(Function(x) x.GetAttribute("Name")))
         Assert.Equal("WinApp.Form1", Form.SelectSingleNode("CodeElement/CodeClasses/CodeClass[@Name='Form1']/FullName").InnerText)
+        ' The web site's export is named by its folder, as its .VBP is.
+        Assert.True(File.Exists(Path.Combine(env.Docs, "WebSite1_DTE.xml")))
+        Assert.False(File.Exists(Path.Combine(env.Docs, "_DTE.xml")))
     End Sub
 
     <Fact>
@@ -149,13 +152,15 @@ Public Class ExportTests
 
     <Fact>
     Public Sub TraceLogIsWrittenToTheDocumentsFolder()
-        Dim env = NewEnv(54, 21, 22)
-        IdeRun.Exec(env, "CSSample/CSSample.sln", "HOTDOC54")
+        Dim env = NewEnv(53, 21, 22)
+        Assert.Empty(IdeRun.Exec(env, "VBSample/VBSample.sln", "HOTDOC53").Messages)
 
-        Dim Log = File.ReadAllText(Path.Combine(env.Docs, "CsApp_LOG.TXT"))
+        Dim Log = File.ReadAllText(Path.Combine(env.Docs, "WinApp_LOG.TXT"))
         Assert.Contains("# 2 ####", Log)
-        Assert.Contains("DefineConstants : DEBUG;TRACE", Log)
-        Assert.Contains(" [●][FileName : [Class1.cs]", Log)
+        Assert.Contains("DefineConstants : TESTMODE=True", Log)
+        Assert.Contains(" [●][FileName : [Form1.vb]", Log)
+        ' The web site's log is named by its folder.
+        Assert.Contains(" [●][FileName : [Default.aspx.vb]", File.ReadAllText(Path.Combine(env.Docs, "WebSite1_LOG.TXT")))
     End Sub
 
     <Fact>
