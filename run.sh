@@ -46,9 +46,12 @@ case $cmd in
     cp "$here/stubs/Tools/cacls/bin/Debug/net48/cacls.exe" "$run/bin/"
     for lang in "$@"; do
       # As the setup program does: the shipped Visual Basic (53) or C# (54) ini set under the edition's number.
-      case $lang in VB) n=48 ;; CS) n=49 ;; VB8) n=53 ;; CS8) n=54 ;; VB9) n=59 ;; CS9) n=60 ;; VB10) n=64 ;; CS10) n=65 ;; esac
+      case $lang in
+        VB) n=48 s=53 ;; CS) n=49 s=54 ;; VB8) n=53 s=53 ;; CS8) n=54 s=54 ;;
+        VB9) n=59 s=53 ;; CS9) n=60 s=54 ;; VB10) n=64 s=53 ;; CS10) n=65 s=54 ;;
+      esac
       for kind in V J M X; do
-        cp "$here/002_HotDocument/src/Ini/HotDoc$kind$([ "${lang:0:2}" = VB ] && echo 53 || echo 54).Ini" "$windir/HotDoc$kind$n.Ini"
+        cp "$here/002_HotDocument/src/Ini/HotDoc$kind$s.Ini" "$windir/HotDoc$kind$n.Ini"
       done
       PATH=$run/bin:$PATH mono "$here/stubs/Tools/InstallUtil/bin/Debug/net48/InstallUtil.exe" \
         "/Args=$ins/" "/Lang=$lang" "$here/001_InsAddFunc/src/bin/Debug/net48/InsAddFunc.dll"
