@@ -198,7 +198,7 @@ Imports System.Runtime.InteropServices
 
     Function HdExecCacls(ByVal TargetFile As String)
         Dim cacls As String
-        cacls = mWinSys32Dir & "\" & "cacls.exe " & """" + TargetFile + """" + " /C /E /G Everyone:F"
+        cacls = mWinSys32Dir & "\" & "cacls.exe " & """" + TargetFile + """" + " /C /E /G Everyone:R"
         Shell(cacls, AppWinStyle.MinimizedNoFocus, True)
     End Function
 

@@ -75,6 +75,18 @@ Public Class InstallClassTests
     End Sub
 
     <Fact>
+    Public Sub InstallGrantsEveryoneOnlyReadOnTheLibraries()
+        Dim Host = Path.Combine(RepoDir, "stubs", "Tools", "InstallUtil", "bin", "Debug", "net48", "InstallUtil.exe")
+        Dim Run = Process.Start(New ProcessStartInfo("mono", """" & Host & """ ""/Args=" & InsDir & """ /Lang=VB8 """ & GetType(InsAddFunc.InstallClass).Assembly.Location & """") With {.UseShellExecute = False, .RedirectStandardOutput = True})
+        Dim Output = Run.StandardOutput.ReadToEnd()
+        Run.WaitForExit()
+
+        Assert.Contains("cacls.exe " & InsDir & "*.dll /C /E /G Everyone:R" & vbLf, Output)
+        Assert.Contains("cacls.exe /MSVBVM60.DLL /C /E /G Everyone:R" & vbLf, Output)
+        Assert.DoesNotContain("Everyone:F", Output)
+    End Sub
+
+    <Fact>
     Public Sub InstallForVisualStudio7ClearsTheLaterFunctionItemsAndLeavesTheAddInFile()
         File.WriteAllText(Path.Combine(WinDir, "HotDocV48.Ini"), "[HOTDOC]" & vbLf & "FUNCITEM(1)=summary" & vbLf & "FUNCITEM(4)=remarks" & vbLf)
         Install("VB")
