@@ -137,7 +137,7 @@ Module PSTRING
                 Exit For
             End If
         Next i
-        pIndexL = n
+        pIndexL = Count
     End Function
 
     ''' <summary>

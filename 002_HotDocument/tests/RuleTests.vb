@@ -40,6 +40,7 @@ Public Class RuleTests
         Assert.Equal("C:\a", pStrIbCpy("C:\a\b.txt", "\"))
         Assert.Equal("b.txt", pStrIbrCpy("C:\a\b.txt", "\"))
         Assert.Equal("none", pStrIbrCpy("none", "\"))
+        Assert.Equal("", pStrLrCpy(vbCrLf & vbCrLf, vbCrLf))
 
         Assert.Equal("ab  c", pExpand("ab" & vbTab & "c", 4))
         Assert.Equal("    x   y", pExpand(vbTab & "x" & vbTab & "y", 4))
