@@ -649,10 +649,10 @@ Module SourceToText
                 Data = EP.GetText(EP.LineLength)
                 Data = GetExecLine(Data, True)
 
-                If Not gLangVB And Not (pIndex(Data, " class ") = 0) And Not (pIndex(Data, ":") = 0) Then
+                If Not gLangVB And Not (pIndex(" " & Data, " class ") = 0) And Not (pIndex(Data, ":") = 0) Then
                     SourceData.ClassData(cnt).InheritsStr = VB.Trim(pStrICpy(pStrIrCpy(Data, ":"), "{"))
                     ' In C#, InheritsStr is the text between ":" and "{" on the first line holding
-                    ' both " class " and ":".
+                    ' both the word "class" and ":".
                     Exit For
                 ElseIf Data = "" Then
                     EP.LineDown(1)

@@ -14,9 +14,9 @@ Module zzDebug
             nProperties = project.Properties
             s = project.UniqueName & vbCrLf
             For Each prop In nProperties
-                ' Properties whose value prints as empty are skipped. One message box is shown per
-                ' project.
-                If prop.Value.ToString() <> "" Then
+                ' Properties without a value, or whose value prints as empty, are skipped. One
+                ' message box is shown per project.
+                If Not prop.Value Is Nothing AndAlso prop.Value.ToString() <> "" Then
                     s = s & prop.Name & vbTab & prop.Value.ToString() & vbTab & prop.Value.GetType().ToString() & vbCrLf
                 End If
             Next
@@ -93,7 +93,7 @@ Module zzDebug
         On Error Resume Next
         ' Reads the first 30 globals. Because of the error handler, indexes past the real count
         ' are passed over without stopping.
-        For i = 1 To 30
+        For i = 0 To 29
             PutLog(i, ggs.VariableNames(i) & " : " & ggs.VariableValue(ggs.VariableNames(i)))
         Next
     End Sub
@@ -130,7 +130,7 @@ Module zzDebug
         Dim i       As Integer
         PutLogInit("TEST")
         On Error Resume Next
-        For i = 1 To 30
+        For i = 0 To 29
             PutLog(i, ggs.VariableNames(i) & " ■ " & ggs.VariableValue(ggs.VariableNames(i)))
         Next
     End Sub
@@ -156,7 +156,7 @@ Module zzDebug
             PutLog(s, ss)
         Next
         For i = 1 To nCodeClass.Children.Count
-            ss = nCodeClass.FullName & " : " & nElement.Name
+            ss = nCodeClass.FullName & " : " & nCodeClass.Children.Item(i).Name
             s = "要素3"
             PutLog(s, ss)
         Next
@@ -166,7 +166,7 @@ Module zzDebug
             PutLog(s, ss)
         Next
         For Each nWord In nCodeClass.ExtenderNames
-            ss = nCodeClass.FullName & " : " & nWord.name
+            ss = nCodeClass.FullName & " : " & nWord
             s = "要素5"
             PutLog(s, ss)
         Next

@@ -78,6 +78,8 @@ Public Class ExportTests
         Assert.Contains("Form=Form1,Form1.cs.FRM|", env.Out("CsApp", "CsApp.VBP"))
         Assert.StartsWith("■Counter" & vbTab & "Public" & vbTab & "Class1.cs" & vbTab & "Object" & vbTab & "CsApp.Counter",
                           env.Out("CsApp", "Counter,Class1.cs.LNF"))
+        ' A class without an access modifier keeps its base class too.
+        Assert.StartsWith("■TenCounter" & vbTab & "Project" & vbTab & "TenCounter.cs" & vbTab & "Counter" & vbTab, env.Out("CsApp", "TenCounter,TenCounter.cs.LNF"))
         Dim Bas = File.ReadAllLines(Path.Combine(env.Tmp, "CsApp", "Counter,Class1.cs.BAS"))
         Assert.Equal("Attribute VB_Name = ""Counter""", Bas(0))
         Assert.Contains("[[●○Procedure○Public○Add○○CsApp.Counter.Add○vsCMFunctionFunction○6○35○]]        [Obsolete(""Use Add2"")]        public int Add(int n)", Bas)
@@ -159,6 +161,7 @@ Public Class ExportTests
         Assert.Contains("# 2 ####", Log)
         Assert.Contains("DefineConstants : TESTMODE=True", Log)
         Assert.Contains(" [●][FileName : [Form1.vb]", Log)
+        Assert.Contains(" [要素3][WinApp.Form1 : btnHello_Click]", Log)
         ' The web site's log is named by its folder.
         Assert.Contains(" [●][FileName : [Default.aspx.vb]", File.ReadAllText(Path.Combine(env.Docs, "WebSite1_LOG.TXT")))
     End Sub

@@ -1,0 +1,9 @@
+namespace CsApp
+{
+    /// <summary>
+    /// Counts in tens.
+    /// </summary>
+    class TenCounter : Counter
+    {
+    }
+}
