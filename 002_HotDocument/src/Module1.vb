@@ -329,6 +329,7 @@ Module Module1
         Dim k As Integer
 
         mGroupFileName = ""
+        ReDim mSelectVBC(MAX_VBPCOUNT)
         tVbpCount = applicationObject.Solution.Count
 
         If tVbpCount = 0 Then
@@ -552,7 +553,7 @@ Module Module1
                     End If
 
                     ' Items without a code model are skipped and get no output line.
-                    If prjItem.Document.ProjectItem.FileCodeModel Is Nothing Then GoTo NextProjItem
+                    If prjItem.Document.ProjectItem.FileCodeModel Is Nothing Then GoTo DOCCLOSE
 
                     ' The progress window is shown for code files only. For forms it is hidden
                     ' before the designer is opened.
@@ -568,6 +569,7 @@ Module Module1
 
                     If SourceToText.SourceToTextMain(prjItem, FormType, BHV, NOTPUTBMPFILE, tVbpFullName) = False Then
 
+                        Call FileClose(tBNFPaseCount)
                         Call FileClose(TmpFile)
                         aPutVbpData = False
                         Exit Function
@@ -608,7 +610,7 @@ Module Module1
                     End If
 BMPDOCPUT:
                     PrintProjLine(TmpFile, FormType, BHV, prjItem.Name, prjItem.Document.FullName)
-
+DOCCLOSE:
                     If ProjectIn Then
                         Call prjItem.Document.Close(vsSaveChanges.vsSaveChangesNo)
                     End If

@@ -54,6 +54,8 @@ Friend Class SelProj
         If Not Find Then
 
             ' With nothing selected the dialog stays open; only Cancel or a selection closes it.
+            ' Closing it from its close box then counts as Cancel.
+            mSelProjReturn = Lib_Renamed.IDCANCEL
             Exit Sub
 
         End If
