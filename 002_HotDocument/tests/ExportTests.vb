@@ -162,6 +162,7 @@ Public Class ExportTests
         Assert.Contains("DefineConstants : TESTMODE=True", Log)
         Assert.Contains(" [●][FileName : [Form1.vb]", Log)
         Assert.Contains(" [要素3][WinApp.Form1 : btnHello_Click]", Log)
+        Assert.Contains(" [要素2][WinApp.Form1 : System.Windows.Forms.Form]", Log)
         ' The web site's log is named by its folder.
         Assert.Contains(" [●][FileName : [Default.aspx.vb]", File.ReadAllText(Path.Combine(env.Docs, "WebSite1_LOG.TXT")))
     End Sub

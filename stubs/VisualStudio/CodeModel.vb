@@ -111,7 +111,9 @@ Public Class FileCodeModelModel
                 e = NewElement(n, Kind, t.BlockStatement.Identifier.Text, ParentName, Into)
                 e.Access = VbAccess(t.BlockStatement.Modifiers, vsCMAccess.vsCMAccessProject)
                 e.IsAbstract = t.BlockStatement.Modifiers.Any(Function(m) m.Text = "MustInherit")
-                e.Bases.Items.AddRange(t.Inherits.SelectMany(Function(i) i.Types).Select(Function(x) New CodeTypeRefModel(x.ToString())))
+                For Each x In t.Inherits.SelectMany(Function(i) i.Types)
+                    NewElement(x, vsCMElement.vsCMElementClass, x.ToString(), "", e.Bases)
+                Next
                 AddVB(t.Members, e.Members, e.FullName, e.Kind)
             ElseIf TypeOf n Is VBS.EnumBlockSyntax Then
                 Dim en = CType(n, VBS.EnumBlockSyntax)
@@ -230,7 +232,11 @@ Public Class FileCodeModelModel
                 e = NewElement(n, Kind, t.Identifier.Text, ParentName, Into)
                 e.Access = CsAccess(t.Modifiers, If(ParentKind Is Nothing Or Equals(ParentKind, vsCMElement.vsCMElementNamespace), vsCMAccess.vsCMAccessProject, vsCMAccess.vsCMAccessPrivate))
                 e.IsAbstract = t.Modifiers.Any(Function(m) m.Text = "abstract")
-                If t.BaseList IsNot Nothing Then e.Bases.Items.AddRange(t.BaseList.Types.Select(Function(x) New CodeTypeRefModel(x.ToString())))
+                If t.BaseList IsNot Nothing Then
+                    For Each x In t.BaseList.Types
+                        NewElement(x, vsCMElement.vsCMElementClass, x.ToString(), "", e.Bases)
+                    Next
+                End If
                 AddCS(t.Members, e.Members, e.FullName, e.Kind)
             ElseIf TypeOf n Is CSS.EnumDeclarationSyntax Then
                 Dim en = CType(n, CSS.EnumDeclarationSyntax)
