@@ -40,8 +40,8 @@ case $cmd in
     runenv
     ins=$run/HotDocument
     mkdir -p "$ins/Etc" "$ins/Menu" "$run/bin"
-    cp "$here"/002_HotDocument/src/bin/Debug/net48/*.dll "$ins/"
-    cp "$here/002_HotDocument/src/Etc/HotDocument.AddIn" "$ins/Etc/"
+    cp "$here"/HotDocument/src/bin/Debug/net48/*.dll "$ins/"
+    cp "$here/HotDocument/src/Etc/HotDocument.AddIn" "$ins/Etc/"
     cp "$here/stubs/Tools/SetAddinMenu/bin/Debug/net48/SetAddinMenu.exe" "$ins/Menu/"
     cp "$here/stubs/Tools/cacls/bin/Debug/net48/cacls.exe" "$run/bin/"
     for lang in "$@"; do
@@ -51,10 +51,10 @@ case $cmd in
         VB9) n=59 s=53 ;; CS9) n=60 s=54 ;; VB10) n=64 s=53 ;; CS10) n=65 s=54 ;;
       esac
       for kind in V J M X; do
-        cp "$here/002_HotDocument/src/Ini/HotDoc$kind$s.Ini" "$windir/HotDoc$kind$n.Ini"
+        cp "$here/HotDocument/src/Ini/HotDoc$kind$s.Ini" "$windir/HotDoc$kind$n.Ini"
       done
       PATH=$run/bin:$PATH mono "$here/stubs/Tools/InstallUtil/bin/Debug/net48/InstallUtil.exe" \
-        "/Args=$ins/" "/Lang=$lang" "$here/001_InsAddFunc/src/bin/Debug/net48/InsAddFunc.dll"
+        "/Args=$ins/" "/Lang=$lang" "$here/InsAddFunc/src/bin/Debug/net48/InsAddFunc.dll"
     done
     ;;
   start)

@@ -14,7 +14,7 @@ Public Class InstallClassTests
     ''' </summary>
     Public Sub New()
         RepoDir = AppDomain.CurrentDomain.BaseDirectory
-        Do Until Directory.Exists(Path.Combine(RepoDir, "001_InsAddFunc"))
+        Do Until File.Exists(Path.Combine(RepoDir, "HotDocument.sln"))
             RepoDir = Path.GetDirectoryName(RepoDir.TrimEnd("/"c))
         Loop
         Dim Root = Path.Combine(Path.GetTempPath(), "instest-" & Guid.NewGuid().ToString("N"))
@@ -23,10 +23,10 @@ Public Class InstallClassTests
         Directory.CreateDirectory(WinDir)
         Directory.CreateDirectory(InsDir & "Etc")
         Directory.CreateDirectory(InsDir & "Menu")
-        For Each f In Directory.GetFiles(Path.Combine(RepoDir, "002_HotDocument", "src", "Ini"))
+        For Each f In Directory.GetFiles(Path.Combine(RepoDir, "HotDocument", "src", "Ini"))
             File.Copy(f, Path.Combine(WinDir, Path.GetFileName(f)))
         Next
-        File.Copy(Path.Combine(RepoDir, "002_HotDocument", "src", "Etc", "HotDocument.AddIn"), InsDir & "Etc/HotDocument.AddIn")
+        File.Copy(Path.Combine(RepoDir, "HotDocument", "src", "Etc", "HotDocument.AddIn"), InsDir & "Etc/HotDocument.AddIn")
         File.Copy(Path.Combine(RepoDir, "stubs", "Tools", "SetAddinMenu", "bin", "Debug", "net48", "SetAddinMenu.exe"), InsDir & "Menu/SetAddinMenu.exe")
         Environment.SetEnvironmentVariable("windir", WinDir)
         Dim Cacls = Path.Combine(RepoDir, "stubs", "Tools", "cacls", "bin", "Debug", "net48")

@@ -18,7 +18,7 @@ Public Class TestEnv
     Public ReadOnly AddInFile As String
 
     Public Shared ReadOnly RepoDir As String = FindRepoDir()
-    Public Shared ReadOnly Examples As String = Path.Combine(RepoDir, "002_HotDocument", "tests", "Examples")
+    Public Shared ReadOnly Examples As String = Path.Combine(RepoDir, "HotDocument", "tests", "Examples")
 
     Public Sub New()
         Root = Path.Combine(Path.GetTempPath(), "hdtest-" & Guid.NewGuid().ToString("N"))
@@ -30,7 +30,7 @@ Public Class TestEnv
         For Each d In {WinDir, AppData, Docs, Tmp}
             Directory.CreateDirectory(d)
         Next
-        For Each f In Directory.GetFiles(Path.Combine(RepoDir, "002_HotDocument", "src", "Ini"))
+        For Each f In Directory.GetFiles(Path.Combine(RepoDir, "HotDocument", "src", "Ini"))
             File.Copy(f, Path.Combine(WinDir, Path.GetFileName(f)))
         Next
         For Each Edition In {53, 54}
@@ -40,7 +40,7 @@ Public Class TestEnv
             SetSetting(Edition, "TMPDIR_VB", Tmp)
         Next
         AddInFile = Path.Combine(Root, "HotDocument.AddIn")
-        File.WriteAllText(AddInFile, File.ReadAllText(Path.Combine(RepoDir, "002_HotDocument", "src", "Etc", "HotDocument.AddIn"), Encoding.Unicode).
+        File.WriteAllText(AddInFile, File.ReadAllText(Path.Combine(RepoDir, "HotDocument", "src", "Etc", "HotDocument.AddIn"), Encoding.Unicode).
                           Replace("$$VSVERSION$$", "8.0").Replace("$$DLLFILENAME$$", GetType(HotDocument.Connect).Assembly.Location), Encoding.Unicode)
         Environment.SetEnvironmentVariable("windir", WinDir)
         Environment.SetEnvironmentVariable("APPDATA", AppData)
@@ -80,7 +80,7 @@ Public Class TestEnv
 
     Private Shared Function FindRepoDir() As String
         Dim d = AppDomain.CurrentDomain.BaseDirectory
-        Do Until Directory.Exists(Path.Combine(d, "002_HotDocument"))
+        Do Until File.Exists(Path.Combine(d, "HotDocument.sln"))
             d = Path.GetDirectoryName(d.TrimEnd("/"c))
         Loop
         Return d
