@@ -65,7 +65,7 @@ Friend Module Comment
     ''' コメント用変換文字列
     ''' </summary>
     ''' <remarks>XMLコメントをコメントに変換する場合に使用</remarks>
-    Public msCom As String = Lib_Renamed.C_COMMENT + "%%  "
+    Public msCom As String = HdLib.C_COMMENT + "%%  "
 #End Region
 
 #Region "■テキスト行の装飾(関数名、イベント名、メンバー名等名前部分の装飾を行う)"
@@ -380,8 +380,8 @@ Friend Module Comment
         Dim sData(MAXPRCMT) As String
 
         ' The comment marker follows the edition of this run (SetGlobalData sets C_COMMENT).
-        msCom = Lib_Renamed.C_COMMENT + "%%  "
-        Call Lib_Renamed.SetDocFixDataArr(sData, FUNCITEM_ENTRY, Lib_Renamed.IniFileTypes.VIniFileType)
+        msCom = HdLib.C_COMMENT + "%%  "
+        Call HdLib.SetDocFixDataArr(sData, FUNCITEM_ENTRY, HdLib.IniFileTypes.VIniFileType)
         iLast = UBound(sData)
         ' Loading stops at the first empty entry. The order of the entries sets the order of the
         ' sections in SetCommentFunc's output.

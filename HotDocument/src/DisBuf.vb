@@ -1,7 +1,7 @@
 Option Strict Off
 Option Explicit On
 ''' <summary>
-''' Hidden form whose timer drives SYSTEM_Renamed.ssleep: while a wait runs (gSleepTime is not 0),
+''' Hidden form whose timer drives SystemCall.ssleep: while a wait runs (gSleepTime is not 0),
 ''' each tick advances gSleepTime by one.
 ''' </summary>
 Friend Class DisBuf

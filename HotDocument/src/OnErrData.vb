@@ -46,7 +46,7 @@ Module OnErrData
             ePutExBoxOK(E_ONERROR_SETDATA, nProjectItem.Name, Err.Description)
         End If
         ' This runs even when the command failed.
-        SYSTEM_Renamed.sDoEvents()
+        SystemCall.sDoEvents()
 
     End Function
 

@@ -54,19 +54,19 @@ Module PropToText
         mOpenFnum = FreeFile()
         '
         If sOpenOutput(VnfFileName, mOpenFnum) Then
-            Call Lib_Renamed.ePutExBoxOK("E_TMPFILEOPEN", VnfFileName, Err.Number)
+            Call HdLib.ePutExBoxOK("E_TMPFILEOPEN", VnfFileName, Err.Number)
             Return False
         End If
         '
-        rDisp(1) = Lib_Renamed.iGetLgIniFile("DisplayModel(1)")
-        rDisp(2) = Lib_Renamed.iGetLgIniFile("DisplayModel(2)")
-        rDisp(3) = Lib_Renamed.iGetLgIniFile("DisplayModel(3)")
-        rRefType(1) = Lib_Renamed.iGetLgIniFile("ReferenceType(1)")
-        rRefType(2) = Lib_Renamed.iGetLgIniFile("ReferenceType(2)")
-        rOnOff(0) = Lib_Renamed.iGetLgIniFile("FX_OnOff(0)")
-        rOnOff(1) = Lib_Renamed.iGetLgIniFile("FX_OnOff(1)")
-        rOptionCompare(0) = Lib_Renamed.iGetLgIniFile("FX_OptionCompare(0)")
-        rOptionCompare(1) = Lib_Renamed.iGetLgIniFile("FX_OptionCompare(1)")
+        rDisp(1) = HdLib.iGetLgIniFile("DisplayModel(1)")
+        rDisp(2) = HdLib.iGetLgIniFile("DisplayModel(2)")
+        rDisp(3) = HdLib.iGetLgIniFile("DisplayModel(3)")
+        rRefType(1) = HdLib.iGetLgIniFile("ReferenceType(1)")
+        rRefType(2) = HdLib.iGetLgIniFile("ReferenceType(2)")
+        rOnOff(0) = HdLib.iGetLgIniFile("FX_OnOff(0)")
+        rOnOff(1) = HdLib.iGetLgIniFile("FX_OnOff(1)")
+        rOptionCompare(0) = HdLib.iGetLgIniFile("FX_OptionCompare(0)")
+        rOptionCompare(1) = HdLib.iGetLgIniFile("FX_OptionCompare(1)")
         Call SetmValueArr()
         ' From here on every failing statement is skipped. A property that this project type or
         ' version lacks just leaves its line out, and once the file is open the function returns
@@ -212,7 +212,7 @@ Module PropToText
             ' is then left out entirely rather than written as a blank line.
             SetNonLineData = ""
         Else
-            tStr = Lib_Renamed.iGetLgIniFileNerr(Title)
+            tStr = HdLib.iGetLgIniFileNerr(Title)
             If tStr = "" Then
                 SetNonLineData = ""
             Else
@@ -264,7 +264,7 @@ Continue_For:
                 ' "PFX_OutputType" and "2" give "PFX_OutputType2". Whatever iGetLgIniFileNerr
                 ' returns replaces the value, and an empty result makes SetNonLineData drop the
                 ' line.
-                Value = Lib_Renamed.iGetLgIniFileNerr(mValueArr(i) & Value): SetIndexToValue = Value
+                Value = HdLib.iGetLgIniFileNerr(mValueArr(i) & Value): SetIndexToValue = Value
                 Exit Function
             End If
         Next

@@ -21,7 +21,7 @@ Friend Class SelProj
 
     Private Sub cmdCancel_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles cmdCancel.Click
 
-        mSelProjReturn = Lib_Renamed.IDCANCEL
+        mSelProjReturn = HdLib.IDCANCEL
 		Me.Close()
     End Sub
 
@@ -39,7 +39,7 @@ Friend Class SelProj
         Dim I As Short
         Dim Find As Boolean
 
-        mSelProjReturn = Lib_Renamed.IDOK
+        mSelProjReturn = HdLib.IDOK
 
         Find = False
         For I = 1 To lstProject.Items.Count
@@ -55,7 +55,7 @@ Friend Class SelProj
 
             ' With nothing selected the dialog stays open; only Cancel or a selection closes it.
             ' Closing it from its close box then counts as Cancel.
-            mSelProjReturn = Lib_Renamed.IDCANCEL
+            mSelProjReturn = HdLib.IDCANCEL
             Exit Sub
 
         End If
@@ -121,11 +121,11 @@ Friend Class SelProj
 
             ' デフォルト設定
 
-            mSelProjReturn = Lib_Renamed.IDOK
+            mSelProjReturn = HdLib.IDOK
 
         End If
 
-        If mSelProjReturn = Lib_Renamed.IDOK Then
+        If mSelProjReturn = HdLib.IDOK Then
 
             ' Deselected entries are blanked in the caller's ByRef array; after Cancel it is left
             ' unchanged.

@@ -298,7 +298,7 @@ Module zzDebug
     ''' "\App1_LOG.TXT".
     ''' </summary>
     Public Sub PutLogInit(ByVal ProjName As String)
-        mLogFile = Lib_Renamed.iGetHdIniFile("PUTTEXTDOCDIR") & "\" & ProjName & "_LOG.TXT"
+        mLogFile = HdLib.iGetHdIniFile("PUTTEXTDOCDIR") & "\" & ProjName & "_LOG.TXT"
         Dim f As Integer
         f = FreeFile()
         FileOpen(f, mLogFile, OpenMode.Output)
@@ -346,7 +346,7 @@ Module zzDebug
             Else
                 s2 = prop.Value.ToString
             End If
-            s = s & prop.Name & " : [" & s2 & "]" & Lib_Renamed.C_CRLF
+            s = s & prop.Name & " : [" & s2 & "]" & HdLib.C_CRLF
         Next
     End Sub
 

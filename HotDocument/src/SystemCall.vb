@@ -6,7 +6,7 @@ Imports System.IO
 ''' <summary>
 ''' Helpers that turn runtime errors into status codes: NORMAL_CODE (0) or ERR_CODE (-1).
 ''' </summary>
-Module SYSTEM_Renamed
+Module SystemCall
 
     Public ATTR_NORMAL As FileAttribute = FileAttribute.Normal
     Public ATTR_VOLUME As FileAttribute = FileAttribute.Volume

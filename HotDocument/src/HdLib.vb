@@ -9,7 +9,7 @@ Imports EnvDTE
 ''' Shared state for the add-in. iSetmIniPath must run before any settings or message read, because
 ''' it sets mIniPath, mWinDir and LPSZFILENAME.
 ''' </summary>
-Module Lib_Renamed
+Module HdLib
 
 #Region "Lib Variable Declarations"
 
@@ -277,9 +277,9 @@ Module Lib_Renamed
         End If
 
         ' The trailing backslash is needed because file names are appended directly.
-        mWinDir = SYSTEM_Renamed.sGetEnv("windir") & "\"
+        mWinDir = SystemCall.sGetEnv("windir") & "\"
 
-        mIniPath = SYSTEM_Renamed.sGetEnv("APPDATA") & "\HotDocument\Ini02\"
+        mIniPath = SystemCall.sGetEnv("APPDATA") & "\HotDocument\Ini02\"
 
         ' This must follow the mIniPath assignment, and it may replace mIniPath with the Windows
         ' folder.
@@ -403,7 +403,7 @@ Module Lib_Renamed
     ''' ByVal.
     ''' </summary>
     Public Sub SetDocFixDataArr(ByVal DataArr() As String, _
-      ByVal Key As String, Optional ByVal IniFileType As Lib_Renamed.IniFileTypes = IniFileTypes.MIniFileType)
+      ByVal Key As String, Optional ByVal IniFileType As HdLib.IniFileTypes = IniFileTypes.MIniFileType)
         Dim i As Integer
 
         For i = 1 To UBound(DataArr)
@@ -423,7 +423,7 @@ Module Lib_Renamed
         Dim FontName As String
         Dim FontSize As Double
 
-        Lib_Renamed.iGetLgLIniFile(ControlLable, Caption, FontName, FontSize)
+        HdLib.iGetLgLIniFile(ControlLable, Caption, FontName, FontSize)
 
         FormName.Text = Caption
         ' Setting the form font also changes child controls that have no font of their own.
@@ -436,7 +436,7 @@ Module Lib_Renamed
         Dim FontName As String
         Dim FontSize As Double
 
-        Lib_Renamed.iGetLgLIniFile(ControlLable, Caption, FontName, FontSize)
+        HdLib.iGetLgLIniFile(ControlLable, Caption, FontName, FontSize)
 
         ' Labels turn the CRLF token into line breaks; form captions do not.
         ControlName.Text = PSTRING.pStrgSub(Caption, FX_CRLF, C_CRLF)
@@ -526,7 +526,7 @@ Module Lib_Renamed
     ''' </summary>
     Public Function IsInsPrg(ByVal ProgType As Integer)
         IsInsPrg = IIf( _
-          SYSTEM_Renamed.sFileAccess(mWinDir & LPSZJAPAN & ProgType & ".Ini") = SYSTEM_Renamed.ATTR_NORMAL, _
+          SystemCall.sFileAccess(mWinDir & LPSZJAPAN & ProgType & ".Ini") = SystemCall.ATTR_NORMAL, _
           True, False)
     End Function
 
@@ -548,16 +548,16 @@ Module Lib_Renamed
 
             LPSZFILENAME = LPSZLGFILENAME & mLgFName & FN_PERIOD & FN_INI
 
-            If SYSTEM_Renamed.sFileAccess(mIniPath & LPSZFILENAME) = SYSTEM_Renamed.ATTR_NORMAL Then
+            If SystemCall.sFileAccess(mIniPath & LPSZFILENAME) = SystemCall.ATTR_NORMAL Then
                 Continue For
             End If
 
-            If SYSTEM_Renamed.sFileAccess(WinDir & LPSZFILENAME) <> SYSTEM_Renamed.ATTR_NORMAL Then
+            If SystemCall.sFileAccess(WinDir & LPSZFILENAME) <> SystemCall.ATTR_NORMAL Then
                 Continue For
             End If
 
-            SYSTEM_Renamed.sMkDir(PSTRING.pStrDirName(PSTRING.pStrDirName(mIniPath)))
-            SYSTEM_Renamed.sMkDir(mIniPath)
+            SystemCall.sMkDir(PSTRING.pStrDirName(PSTRING.pStrDirName(mIniPath)))
+            SystemCall.sMkDir(mIniPath)
 
             ' These names are derived from LPSZFILENAME, so they must follow its assignment above.
             LgFirstName = iSetLgIniFileName()
@@ -565,14 +565,14 @@ Module Lib_Renamed
             XmlDatFName = iSetxIniFileName()
 
             ' HotDocVXXに対して処理
-            SYSTEM_Renamed.sFileCopy(WinDir & LPSZFILENAME, mIniPath & LPSZFILENAME)
+            SystemCall.sFileCopy(WinDir & LPSZFILENAME, mIniPath & LPSZFILENAME)
             'HotDocの言語毎Iniファイル
-            SYSTEM_Renamed.sFileCopy(WinDir & LgFirstName, mIniPath & LgFirstName)
+            SystemCall.sFileCopy(WinDir & LgFirstName, mIniPath & LgFirstName)
             'XXDataの言語毎Iniファイル
-            SYSTEM_Renamed.sFileCopy(WinDir & XmlDatFName, mIniPath & XmlDatFName)
+            SystemCall.sFileCopy(WinDir & XmlDatFName, mIniPath & XmlDatFName)
 
             'MetaDataの言語毎Iniファイル
-            If Not SYSTEM_Renamed.sFileCopy(WinDir & MetaDatFName, mIniPath & MetaDatFName) Then
+            If Not SystemCall.sFileCopy(WinDir & MetaDatFName, mIniPath & MetaDatFName) Then
                 ' After a failed copy, all later reads and writes use the Windows folder. Later
                 ' iterations then find their file there and skip copying.
                 mIniPath = WinDir
