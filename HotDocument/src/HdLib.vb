@@ -89,7 +89,7 @@ Module HdLib
     Public Const C_COL As String = ":"
     Public Const C_SCOL As String = ";"
     Public Const C_EQ As String = "="
-    Public Const C_PLATH As String = "+"
+    Public Const C_PLUS As String = "+"
     Public Const C_VBAR As String = "|"
     Public Const C_MPARL As String = "["
     Public Const C_MPARR As String = "]"
@@ -418,12 +418,12 @@ Module HdLib
             End If
         Next
     End Sub
-    Public Sub SetFrmLabel(ByRef FormName As System.Windows.Forms.Form, ByRef ControlLable As String)
+    Public Sub SetFrmLabel(ByRef FormName As System.Windows.Forms.Form, ByRef ControlLabel As String)
         Dim Caption As String
         Dim FontName As String
         Dim FontSize As Double
 
-        HdLib.iGetLgLIniFile(ControlLable, Caption, FontName, FontSize)
+        HdLib.iGetLgLIniFile(ControlLabel, Caption, FontName, FontSize)
 
         FormName.Text = Caption
         ' Setting the form font also changes child controls that have no font of their own.
@@ -431,12 +431,12 @@ Module HdLib
 
     End Sub
 
-    Public Sub SetCtlLabel(ByRef ControlName As System.Windows.Forms.Label, ByRef ControlLable As String)
+    Public Sub SetCtlLabel(ByRef ControlName As System.Windows.Forms.Label, ByRef ControlLabel As String)
         Dim Caption As String
         Dim FontName As String
         Dim FontSize As Double
 
-        HdLib.iGetLgLIniFile(ControlLable, Caption, FontName, FontSize)
+        HdLib.iGetLgLIniFile(ControlLabel, Caption, FontName, FontSize)
 
         ' Labels turn the CRLF token into line breaks; form captions do not.
         ControlName.Text = PSTRING.pStrgSub(Caption, FX_CRLF, C_CRLF)

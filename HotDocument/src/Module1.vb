@@ -244,12 +244,12 @@ Module Module1
 
         mtProjectCount = 0
         For Each pProject In applicationObject.Solution.Projects
-            If IsTargerPrj(pProject) And mtProjectCount < MAX_VBPCOUNT Then
+            If IsTargetPrj(pProject) And mtProjectCount < MAX_VBPCOUNT Then
 
 
                 ' mVBDPrj keeps only the value for the last project added, and that value feeds
                 ' the WINFORM key.
-                mVBDPrj = IsTargerDPrj(nProjectIndex(pProject))
+                mVBDPrj = IsTargetDPrj(nProjectIndex(pProject))
                 mtProjectCount = mtProjectCount + 1
                 mtProject(mtProjectCount) = pProject
             ElseIf nProjectIndex(pProject) = "ETP" Then
@@ -266,24 +266,24 @@ Module Module1
     ''' Web site projects are accepted whatever the language. Other projects must have the project
     ''' index that matches gLangVB.
     ''' </summary>
-    Private Function IsTargerPrj(ByVal ProjectName As Project) As Boolean
+    Private Function IsTargetPrj(ByVal ProjectName As Project) As Boolean
         Dim ProjectIndex As String
 
         If IsWebProject2005(ProjectName) Then
-            IsTargerPrj = True
+            IsTargetPrj = True
         Else
             ProjectIndex = nProjectIndex(ProjectName)
             If gLangVB Then
-                IsTargerPrj = IIf(ProjectIndex = "VBPROJ" Or ProjectIndex = "VBDPROJ", True, False)
+                IsTargetPrj = IIf(ProjectIndex = "VBPROJ" Or ProjectIndex = "VBDPROJ", True, False)
             Else
-                IsTargerPrj = IIf(ProjectIndex = "CSPROJ" Or ProjectIndex = "CSDPROJ", True, False)
+                IsTargetPrj = IIf(ProjectIndex = "CSPROJ" Or ProjectIndex = "CSDPROJ", True, False)
             End If
         End If
     End Function
 
-    Private Function IsTargerDPrj(ByVal Index As String) As Integer
+    Private Function IsTargetDPrj(ByVal Index As String) As Integer
         ' CInt(True) is -1, so this gives -1 for VBDPROJ or CSDPROJ and 0 otherwise.
-        IsTargerDPrj = CInt(Index = "VBDPROJ" Or Index = "CSDPROJ")
+        IsTargetDPrj = CInt(Index = "VBDPROJ" Or Index = "CSDPROJ")
     End Function
 
     ''' <summary>
@@ -303,8 +303,8 @@ Module Module1
             If Not nProjectItem.SubProject Is Nothing Then
                 pProject = SetmtProject(nProjectItem.SubProject)
 
-                If IsTargerPrj(pProject) And mtProjectCount < MAX_VBPCOUNT Then
-                    mVBDPrj = IsTargerDPrj(nProjectIndex(pProject))
+                If IsTargetPrj(pProject) And mtProjectCount < MAX_VBPCOUNT Then
+                    mVBDPrj = IsTargetDPrj(nProjectIndex(pProject))
                     mtProjectCount = mtProjectCount + 1
                     mtProject(mtProjectCount) = pProject
                 End If
@@ -439,7 +439,7 @@ Module Module1
         Dim vbdfilelength As Short
         Dim TmpFile As Short
         Dim tPaseCount As Short
-        Dim tBNFPaseCount As Short
+        Dim tBNFFileNum As Short
         Dim tVbpFullName(MAX_VBCOUNT) As String
         Dim tNetProjTmpStr As String
 
@@ -494,9 +494,8 @@ Module Module1
                     Exit Function
                 End If
                 tNetProjTmpFullName = mPrjTmpDirName & ProjectName & "_Doc.BNF"
-                ' tBNFPaseCount holds the file number of the _Doc.BNF output.
-                tBNFPaseCount = FreeFile()
-                If sOpenOutput(tNetProjTmpFullName, tBNFPaseCount) <> 0 Then
+                tBNFFileNum = FreeFile()
+                If sOpenOutput(tNetProjTmpFullName, tBNFFileNum) <> 0 Then
                     ePutExBoxOK("E_TMPFILEOPEN", tNetProjTmpFullName, CStr(Err.Number))
                     aPutVbpData = False
                     ' The .VBP output is already open at this point, so it is closed before
@@ -517,7 +516,7 @@ Module Module1
                 End If
                 tNetProjTmpStr = mPrjTmpDirName & ProjectName & ".VNF"
                 If PropToText.aPutVbpInfo(applicationObject, mtProject(j), tNetProjTmpStr) = False Then
-                    Call FileClose(tBNFPaseCount)
+                    Call FileClose(tBNFFileNum)
                     Call FileClose(TmpFile)
                     Exit Function
                 End If
@@ -569,7 +568,7 @@ Module Module1
 
                     If SourceToText.SourceToTextMain(prjItem, FormType, BHV, NOTPUTBMPFILE, tVbpFullName) = False Then
 
-                        Call FileClose(tBNFPaseCount)
+                        Call FileClose(tBNFFileNum)
                         Call FileClose(TmpFile)
                         aPutVbpData = False
                         Exit Function
@@ -606,7 +605,7 @@ Module Module1
                         Call iWriteHdIniFile("VSMINORVER", "2")
                         Call iWriteHdIniFile(ADDINEXECSTAT, 4)
                         Call aWaitAddIn2HotDoc(1, 1, 1)
-                        PrintLine(tBNFPaseCount, FilePathName)
+                        PrintLine(tBNFFileNum, FilePathName)
                     End If
 BMPDOCPUT:
                     PrintProjLine(TmpFile, FormType, BHV, prjItem.Name, prjItem.Document.FullName)
@@ -619,7 +618,7 @@ NextProjItem:
                     mtSourceFiles(k) = Nothing
                 Next k
 
-                Call FileClose(tBNFPaseCount)
+                Call FileClose(tBNFFileNum)
                 Call FileClose(TmpFile)
 
                 If gPutXml = True Then XML.PrintXMLFileEnd(ProjectName & "_DTE.xml")

@@ -296,7 +296,7 @@ Continue_For:
     ' ---------------------------------------------------------------------------
     Public Function PutWebData(ByVal nProject As EnvDTE.Project, ByVal WebClassFName() As String)
         Dim nProjectItem As EnvDTE.ProjectItem, nSubItem As EnvDTE.ProjectItem, nSubItem2 As EnvDTE.ProjectItem
-        Dim mErr1chn As Short, s As String
+        Dim mWebReferFnum As Short, s As String
         Dim m As Integer
         '
         Dim mVSProject As VSLangProj.VSProject
@@ -315,10 +315,10 @@ Continue_For:
         '
         If nProjectItem Is Nothing Then Exit Function
         '
-        mErr1chn = FreeFile()
+        mWebReferFnum = FreeFile()
         '
         '
-        If sOpenOutput(mPrjTmpDirName & "WebRefer.txt", mErr1chn) Then Exit Function
+        If sOpenOutput(mPrjTmpDirName & "WebRefer.txt", mWebReferFnum) Then Exit Function
         '
         '親項目アイテムの補集
         '
@@ -349,7 +349,7 @@ Continue_For:
                   & GetProp(nSubItem2.Properties, "FullPath")
             End If
             '
-            PrintLine(mErr1chn, s)
+            PrintLine(mWebReferFnum, s)
             '
             For Each nSubItem In nSubItem2.ProjectItems
                 '
@@ -387,12 +387,12 @@ Continue_For:
                   & GetProp(nSubItem.Properties, "IsLink") & vbTab _
                   & GetProp(nSubItem.Properties, "IsDesignTimeBuildInput")
 
-                PrintLine(mErr1chn, s)
+                PrintLine(mWebReferFnum, s)
             Next
         Next
         '
         Dim errs(0) As Integer
-        errs(0) = mErr1chn
+        errs(0) = mWebReferFnum
         FileClose(errs)
         '
         Return m

@@ -1044,13 +1044,13 @@ Module SourceToText
                             COutCmt = False
                         End If
                         IsSkip = True
-                    ElseIf Not (LCR = "") And IsBlacet(nData) Then
+                    ElseIf Not (LCR = "") And IsBracket(nData) Then
                         Print(OutFileNum, LCR & nData)
                         CIncCmt = True
                         IsSkip = True
                     Else
                         If CIncCmt Then
-                            If (IsBlacet(nData) Or sLine = "") Then
+                            If (IsBracket(nData) Or sLine = "") Then
                                 IsSkip = True
                             ElseIf Not pIndex(SetDevData(LCR, SNN_DATA), SN_END) = 0 Then
                                 CIncCmt = False
@@ -1083,13 +1083,13 @@ Module SourceToText
     ''' True only for a line that begins with "[" and ends with "]" once quoted text and comments
     ''' are removed.
     ''' </summary>
-    Private Function IsBlacet(ByVal LineData As String) As Boolean
+    Private Function IsBracket(ByVal LineData As String) As Boolean
         If pIndex(LineData, "[") = 0 Or pIndex(LineData, "]") = 0 Then
-            IsBlacet = False
+            IsBracket = False
         Else
             LineData = pStrWBtNull(LineData, """", """")
             LineData = GetExecLine(LineData, True)
-            IsBlacet = (Not pStrArg1LCmp("[", LineData) And Not pStrArg1LTCmp("]", LineData))
+            IsBracket = (Not pStrArg1LCmp("[", LineData) And Not pStrArg1LTCmp("]", LineData))
         End If
     End Function
 

@@ -434,7 +434,7 @@ GoNext:
     Private Sub PrintXMLSourceStruct(ByRef StructData() As SourceToText.STRUCTINFO, ByVal sCount As Integer, ByVal StructType As String, ByVal CodeElementEmt As XmlElement)
         Dim sumEmt As XmlElement
         Dim subEmt As XmlElement
-        Dim sUMMemEmt As XmlElement
+        Dim sumMemEmt As XmlElement
         Dim subMemEmt As XmlElement
         Dim i As Integer
         Dim j As Integer
@@ -454,11 +454,11 @@ GoNext:
             mkElement(subEmt, "Kind", StructData(i).Kind)
 
 
-            sUMMemEmt = mkElement(subEmt, StructType + SN_MEMBER + SN_S)
+            sumMemEmt = mkElement(subEmt, StructType + SN_MEMBER + SN_S)
 
             ' MemberData is 1-based, with MemberCount entries per structure.
             For j = 1 To StructData(i).MemberCount
-                subMemEmt = mkElementAtt(sUMMemEmt, StructType + SN_MEMBER, SN_NAME, StructData(i).MemberData(j).Name)
+                subMemEmt = mkElementAtt(sumMemEmt, StructType + SN_MEMBER, SN_NAME, StructData(i).MemberData(j).Name)
                 ' Member lines come from XStartLine/XEndLine, not StartLine/EndLine.
                 mkElement(subMemEmt, "StartLine", CStr(StructData(i).MemberData(j).XStartLine))
                 mkElement(subMemEmt, "EndLine", CStr(StructData(i).MemberData(j).XEndLine))
@@ -467,7 +467,7 @@ GoNext:
                 subMemEmt = Nothing
 
             Next
-            sUMMemEmt = Nothing
+            sumMemEmt = Nothing
             subEmt = Nothing
         Next
         sumEmt = Nothing

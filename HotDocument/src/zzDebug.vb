@@ -87,7 +87,7 @@ Module zzDebug
         MsgBox("Clearing the Command window...")
         commandWin.Clear()
     End Sub
-    Sub ccc(ByVal ggs As EnvDTE.Globals)
+    Sub TestPutGlobals(ByVal ggs As EnvDTE.Globals)
         Dim i As Integer
         PutLogInit("TEST")
         On Error Resume Next
@@ -215,8 +215,8 @@ Module zzDebug
     Sub TestPut(ByVal applicationObject As EnvDTE.DTE, ByVal nProject As EnvDTE.Project, ByVal VnfFileName As String)
         Dim s       As String
         Dim i       As Integer
-        Dim nModule As VSLangProj.VSProject
-        Dim nKUrll  As VSLangProj.Imports
+        Dim nVSProject As VSLangProj.VSProject
+        Dim nImports  As VSLangProj.Imports
         Dim nWebReferencesFolder As EnvDTE.ProjectItem
         Dim nProjectItem As EnvDTE.ProjectItem
         Dim nChildProjectItem As EnvDTE.ProjectItem
@@ -270,15 +270,15 @@ Module zzDebug
         s = s & "# 5 ################################################################" + vbCrLf
         ' Sections 5 and 6 expect the project object to be a VSLangProj.VSProject. For other
         ' project kinds the failing statements are skipped by the error handler above.
-        nModule = nProject.Object
-        nKUrll = nModule.Imports
+        nVSProject = nProject.Object
+        nImports = nVSProject.Imports
 
-        For i = 1 To nKUrll.Count
-            s = s & nKUrll.Item(i).ToString & vbCrLf
+        For i = 1 To nImports.Count
+            s = s & nImports.Item(i).ToString & vbCrLf
         Next
 
         s = s & "# 6 ################################################################" + vbCrLf
-        nWebReferencesFolder = nModule.WebReferencesFolder
+        nWebReferencesFolder = nVSProject.WebReferencesFolder
 
         s = s & "[" & nWebReferencesFolder.Name & ":" & nWebReferencesFolder.FileCount & "]" & vbCrLf
         For Each nProjectItem In nWebReferencesFolder.ProjectItems
