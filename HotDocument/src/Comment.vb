@@ -85,7 +85,7 @@ Friend Module Comment
         ' procedure and matches another kind gets only the procedure marker.
         Dim Att As String
 
-        Att = SetAttDataFunc(Line, SourceData.FuncData, "Procedure", XmlComment, AttEndLine)
+        Att = SetAttDataFunc(Line, SourceData.FuncData, SN_PROC, XmlComment, AttEndLine)
         If Att <> "" Then Return Att
         ' Delegates and events pass "" for AttEndLine, so any end marker set for them is dropped;
         ' an empty kind also makes Data the marker name.
@@ -125,16 +125,16 @@ Friend Module Comment
         Dim i As Integer
         Dim sRet As String
 
-        For i = 1 To 1024
+        For i = 1 To SRCDATAMAX
             If FuncData(i).StartLine = Line Then
-                If kind = "Procedure" Then
+                If kind = SN_PROC Then
                     XmlComment = SetCommentFunc(FuncData(i).DocComment)
                 Else
                     XmlComment = SetCommentSummary(FuncData(i).DocComment)
                 End If
                 ' Only one marker is returned per line, so outside VB a procedure that starts and
                 ' ends on the same line gets its end marker through AttEndLine instead.
-                If Not gLangVB And FuncData(i).EndLine = Line And kind = "Procedure" Then
+                If Not gLangVB And FuncData(i).EndLine = Line And kind = SN_PROC Then
                     AttEndLine = "[[●○End" & kind & "○]]"
                 End If
                 ' Fields: kind, access, name, empty, full name, data, line count, start line. With
@@ -175,7 +175,7 @@ Friend Module Comment
                 ByRef XmlComment As String) As String
         Dim i, j As Integer
 
-        For i = 1 To 1024
+        For i = 1 To SRCDATAMAX
             If StructData(i).StartLine = Line Then
                 XmlComment = SetCommentSummary(StructData(i).DocComment) & SetAllXMLComment(StructData(i).DocComment)
                 Return "[[●○" & _
@@ -216,7 +216,7 @@ Friend Module Comment
                 ByRef XmlComment As String) As String
         Dim i, nCount, nStart As Integer
 
-        For i = 1 To 1024
+        For i = 1 To SRCDATAMAX
             If CnstVarbData(i).StartLine = Line Then
                 nCount = nCount + 1
                 If nCount = 1 Then nStart = i
@@ -249,7 +249,7 @@ Friend Module Comment
             ByRef XmlComment As String) As String
         Dim i As Integer
 
-        For i = 1 To 1024
+        For i = 1 To SRCDATAMAX
             If EnumData(i).StartLine = Line Then
                 XmlComment = SetCommentSummary(EnumData(i).DocComment) & SetAllXMLComment(EnumData(i).DocComment)
                 Return "[[●○" & _
@@ -280,7 +280,7 @@ Friend Module Comment
                     ByRef XmlComment As String) As String
         Dim i As Integer
 
-        For i = 1 To 1024
+        For i = 1 To SRCDATAMAX
             ' No XmlComment is set for namespaces, so the caller's value stays as it was.
             If NamespaceData(i).StartLine = Line Then
                 Return "[[●○" & _
@@ -312,7 +312,7 @@ Friend Module Comment
                     ByRef XmlComment As String, ByVal SingleLine As Boolean) As String
         Dim i As Integer
 
-        For i = 1 To 1024
+        For i = 1 To SRCDATAMAX
             If ClassData(i).StartLine = Line Then
                 ' IIf evaluates both arguments, so both conversions always run; SingleLine only
                 ' picks which result is kept.
@@ -348,7 +348,7 @@ Friend Module Comment
 
         ' There is no StartLine = 0 stop here, so all 1024 slots are scanned. The second field is
         ' Type rather than Access.
-        For i = 1 To 1024
+        For i = 1 To SRCDATAMAX
             If EventCsData(i).StartLine = Line Then
                 Return "[[●○" & _
                         EventCsData(i).Data & "○" & _

@@ -513,11 +513,11 @@ Module HdLib
     End Function
 
     Public Function IsProgHotCat() As Boolean
-        IsProgHotCat = IIf(gAppExeName = "HOTCAT", True, False)
+        IsProgHotCat = IIf(gAppExeName = HCEXECNAME, True, False)
     End Function
 
     Public Function IsProgHotPlate() As Boolean
-        IsProgHotPlate = IIf(gAppExeName = "HOTPLATE", True, False)
+        IsProgHotPlate = IIf(gAppExeName = HPEXECNAME, True, False)
     End Function
 
     ''' <summary>

@@ -108,7 +108,7 @@ Module Module1
             Next
 
             If pVbVerOK = False Then
-                ePutExBoxOK("E_VBVERERR", .Version)
+                ePutExBoxOK(E_VBVERERR, .Version)
                 aPutVbpDataInit = False
                 Exit Function
             End If
@@ -124,7 +124,7 @@ Module Module1
             End If
             Call SetFuncCommentInit()
             mDisplayModel = .DisplayMode
-            If mCheckExecStat(20) = 0 Then
+            If mCheckExecStat(X_DARK) = 0 Then
                 .MainWindow.WindowState = EnvDTE.vsWindowState.vsWindowStateMaximize
             End If
 
@@ -212,7 +212,7 @@ Module Module1
                         prjItem = mtSourceFiles(j)
 
                         If prjItem.IsDirty Then
-                            ePutExBoxOK("E_NOTSAVEDFILES", tProject.Name, prjItem.Name)
+                            ePutExBoxOK(E_NOTSAVEDFILES, tProject.Name, prjItem.Name)
                             aCheckSaved = False
                             Exit Function
                         End If
@@ -333,7 +333,7 @@ Module Module1
         tVbpCount = applicationObject.Solution.Count
 
         If tVbpCount = 0 Then
-            ePutExBoxOK("E_NOTTARGETVBP")
+            ePutExBoxOK(E_NOTTARGETVBP)
             aSelectVbp = False
             Exit Function
         End If
@@ -353,7 +353,7 @@ Module Module1
         Next i
 
         If mtProjectCount = 0 Then
-            ePutExBoxOK("E_NOTARGETVBPFILE" & gLblProg, Err.Number)
+            ePutExBoxOK(E_NOTARGETVBPFILE & gLblProg, Err.Number)
             aSelectVbp = False
             Exit Function
         End If
@@ -402,7 +402,7 @@ Module Module1
 
         TmpFile = FreeFile()
         If sOpenOutput(tVbpTmpFullName, TmpFile) <> 0 Then
-            ePutExBoxOK("E_TMPFILEOPEN", tVbpTmpFullName, CStr(Err.Number))
+            ePutExBoxOK(E_TMPFILEOPEN, tVbpTmpFullName, CStr(Err.Number))
             aSelectVbp = False
             Exit Function
         End If
@@ -489,14 +489,14 @@ Module Module1
                 tVbpTmpFullName = mPrjTmpDirName & ProjectName & ".VBP"
                 TmpFile = FreeFile()
                 If sOpenOutput(tVbpTmpFullName, TmpFile) <> 0 Then
-                    ePutExBoxOK("E_TMPFILEOPEN", tVbpTmpFullName, CStr(Err.Number))
+                    ePutExBoxOK(E_TMPFILEOPEN, tVbpTmpFullName, CStr(Err.Number))
                     aPutVbpData = False
                     Exit Function
                 End If
                 tNetProjTmpFullName = mPrjTmpDirName & ProjectName & "_Doc.BNF"
                 tBNFFileNum = FreeFile()
                 If sOpenOutput(tNetProjTmpFullName, tBNFFileNum) <> 0 Then
-                    ePutExBoxOK("E_TMPFILEOPEN", tNetProjTmpFullName, CStr(Err.Number))
+                    ePutExBoxOK(E_TMPFILEOPEN, tNetProjTmpFullName, CStr(Err.Number))
                     aPutVbpData = False
                     ' The .VBP output is already open at this point, so it is closed before
                     ' returning.
@@ -560,7 +560,7 @@ Module Module1
                         Call aExecInfoShow(True)
                     End If
 
-                    If mCheckExecStat(22) <> 0 Then
+                    If mCheckExecStat(X_ADDINPUTTEST) <> 0 Then
                         LogBuf = ""
                         Call zPrintProperty(prjItem.Properties, LogBuf)
                         Call PutLog("●", LogBuf)
@@ -590,7 +590,7 @@ Module Module1
                             Call objwin3.Close(vsSaveChanges.vsSaveChangesNo)
                             Call sDoEvents()
                         End If
-                        If mDisplayModel = 1 Then
+                        If mDisplayModel = vsDisplay.vsDisplayMDI Then
                             applicationObject.ActiveWindow.WindowState = EnvDTE.vsWindowState.vsWindowStateMaximize
                             Call sDoEvents()
                         End If
@@ -630,11 +630,11 @@ NextProjItem:
         ' An empty mGroupFileName means the single-project path. In that case the last .VBP
         ' written is handed over with VBFILETYPE 1.
         If mGroupFileName = "" Then
-            Call iWriteHdIniFile("ADDIN2HOTDOC" & gLblProg, tVbpTmpFullName)
-            Call iWriteHdIniFile("VBFILETYPE", "1")
+            Call iWriteHdIniFile(ADDIN2HOTDOC_ENTRY & gLblProg, tVbpTmpFullName)
+            Call iWriteHdIniFile(VBFILETYPE_ENTRY, "1")
         Else
-            Call iWriteHdIniFile("ADDIN2HOTDOC" & gLblProg, mGroupFileName)
-            Call iWriteHdIniFile("VBFILETYPE", "0")
+            Call iWriteHdIniFile(ADDIN2HOTDOC_ENTRY & gLblProg, mGroupFileName)
+            Call iWriteHdIniFile(VBFILETYPE_ENTRY, "0")
         End If
         Call iWriteHdIniFile("TABSTOP", gTabSize)
         Call iWriteHdIniFile("INDENTSIZE", gIndentSize)
@@ -776,11 +776,11 @@ NextProjItem:
     Public Sub SetGlobalData(ByVal applicationObject As DTE, ByVal ProgType As Integer)
         ' The ini file name is set before any ini read below, e.g. ProgType 2 gives
         ' "HotDocV2.Ini".
-        LPSZFILENAME = "HotDocV" & ProgType & ".Ini"
+        LPSZFILENAME = LPSZLGFILENAME & ProgType & FN_PERIOD & FN_INI
         gLangVB = IIf(Val(iGetHdIniFile("NETLANG")) = 0, True, False)
         ' The "_CS" suffix keeps C# settings in separate keys, e.g. ADDINEXECSTAT_CS.
         gLblProg = IIf(gLangVB, "", "_CS")
-        ADDINEXECSTAT = "ADDINEXECSTAT" & gLblProg
+        ADDINEXECSTAT = ADDINEXECSTAT_ENTRY & gLblProg
         C_CRLF = vbCrLf
         C_VIN = iGetLgIniFile("C_VIN")
         If gLangVB Then
@@ -800,7 +800,7 @@ NextProjItem:
         If TMPDIR_VB = "" Then
             ' The ANSI call fills the buffer, and the text is cut at the first null. GetTempPath
             ' returns a path ending in "\", matching the other branch.
-            tmpDirPath = New String(Chr(0), 256)
+            tmpDirPath = New String(vbNullChar, 256)
             GetTempPath(256, tmpDirPath)
             gTmpDirName = pStrICpy(tmpDirPath, vbNullChar)
         Else
@@ -866,7 +866,7 @@ NextProjItem:
     Private Sub aExecInfoShow(ByRef ShowStat As Boolean)
         Static aExecInfoShowStat As Boolean
 
-        If mCheckExecStat(20) Then
+        If mCheckExecStat(X_DARK) Then
             Call ssleep(gVbIniDataSleepTime)
             Exit Sub
         End If

@@ -54,7 +54,7 @@ Module PropToText
         mOpenFnum = FreeFile()
         '
         If sOpenOutput(VnfFileName, mOpenFnum) Then
-            Call HdLib.ePutExBoxOK("E_TMPFILEOPEN", VnfFileName, Err.Number)
+            Call HdLib.ePutExBoxOK(E_TMPFILEOPEN, VnfFileName, Err.Number)
             Return False
         End If
         '
@@ -127,7 +127,7 @@ Module PropToText
         '
         For Each oRef In nProject.Object.References
             s = s & oRef.Name & vbTab
-            s = s & IIf((oRef.Type = VSLangProj.prjReferenceType.prjReferenceTypeAssembly), rRefType(1), rRefType(2)) & Chr(9)
+            s = s & IIf((oRef.Type = VSLangProj.prjReferenceType.prjReferenceTypeAssembly), rRefType(1), rRefType(2)) & vbTab
             s = s & oRef.Version & vbTab
             s = s & oRef.Path & vbTab
             s = s & pStrgSub(Trim(oRef.Description), C_CRLF, "･･")
@@ -188,7 +188,7 @@ Module PropToText
         Call Print(mOpenFnum, s)
         s = ""
         '
-        If mCheckExecStat(22) <> 0 Then Call TestPut(applicationObject, nProject, VnfFileName)
+        If mCheckExecStat(X_ADDINPUTTEST) <> 0 Then Call TestPut(applicationObject, nProject, VnfFileName)
         '
         Dim errs(0) As Integer
 

@@ -107,11 +107,11 @@ Friend Class SelProj
 
         ' ハンドルを一番前にする
 
-        SetWindowPos(DefInstance.Handle.ToInt32(), -1, 0, 0, 0, 0, 3)
+        SetWindowPos(DefInstance.Handle.ToInt32(), HWND_TOPMOST, 0, 0, 0, 0, SWP_NOMOVE Or SWP_NOSIZE)
 
         ' A nonzero flag skips the dialog, so every project keeps its initial True check and
         ' nothing is blanked.
-        If mCheckExecStat(21) = 0 Then
+        If mCheckExecStat(X_SELECTION) = 0 Then
 
             ' ﾃﾞｨｱﾛｸﾞフォーム表示
 

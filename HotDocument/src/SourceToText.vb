@@ -245,7 +245,7 @@ Module SourceToText
 
         For Each nCodeElement In nCodeElements
 
-            If (mCheckExecStat(22)) Then
+            If (mCheckExecStat(X_ADDINPUTTEST)) Then
                 If nCodeElement.Kind = vsCMElement.vsCMElementClass Then DebugPrintClass(CType(nCodeElement, CodeClass))
             End If
 
@@ -318,7 +318,7 @@ Module SourceToText
         lCnt = SourceData.lCount
         tCnt = SourceData.tCount
 
-        If (mCheckExecStat(27)) Then
+        If (mCheckExecStat(X_ADDINSETSRCERR)) Then
             ' Once on, Resume Next stays in force for the rest of this procedure, so a failed read
             ' leaves its field unset while the entry and its count are still kept.
             On Error Resume Next
@@ -931,7 +931,7 @@ Module SourceToText
         ' With no selection, an empty .FRM or .BAS file is still created under the given
         ' ClassName, and the call returns True.
         If nProjectItems.Document.Selection Is Nothing Then
-            System.IO.File.Create(mPrjTmpDirName & ClassName + "," & FName & "." & VB.IIf(FormType, "FRM", "BAS")).Close()
+            System.IO.File.Create(mPrjTmpDirName & ClassName + "," & FName & "." & VB.IIf(FormType, FN_FRM, FN_BAS)).Close()
             SourceToTextMain = True
         Else
             SeField = nProjectItems.Document.Selection.TopPoint.CreateEditPoint()
@@ -955,10 +955,10 @@ Module SourceToText
                 ' The extension follows the first recorded class or module: MNF for a module, LNF
                 ' otherwise, including when none was recorded. A case-insensitive match in
                 ' WebClassFName gives WNF.
-                FileExt = VB.IIf(SourceData.ClassData(1).Data = SN_MODULE, "MNF", "LNF")
+                FileExt = VB.IIf(SourceData.ClassData(1).Data = SN_MODULE, FN_MNF, FN_LNF)
                 For cnt = 1 To WebClassFNameCnt
                     If UCase(WebClassFName(cnt)) = UCase(nProjectItems.Document.FullName) Then
-                        FileExt = "WNF"
+                        FileExt = FN_WNF
                         Exit For
                     End If
                 Next
@@ -989,8 +989,8 @@ Module SourceToText
         Dim OutFileNum As Short
         OutFileNum = VB.FreeFile()
 
-        If sOpenOutput(mPrjTmpDirName & SourceData.ClassName & "," & FileName & "." & VB.IIf(FormType, "FRM", "BAS"), OutFileNum) <> 0 Then
-            ePutExBoxOK("E_TMPFILEOPEN", mPrjTmpDirName & SourceData.ClassName & "," & FileName & "." & VB.IIf(FormType, "FRM", "BAS"), CStr(Err.Number))
+        If sOpenOutput(mPrjTmpDirName & SourceData.ClassName & "," & FileName & "." & VB.IIf(FormType, FN_FRM, FN_BAS), OutFileNum) <> 0 Then
+            ePutExBoxOK(E_TMPFILEOPEN, mPrjTmpDirName & SourceData.ClassName & "," & FileName & "." & VB.IIf(FormType, FN_FRM, FN_BAS), CStr(Err.Number))
             PrintSource = False
             Exit Function
         End If
@@ -999,7 +999,7 @@ Module SourceToText
 
         ' With a class name, the output starts with a VB_Name attribute line carrying it.
         If SourceData.ClassName <> "" Then
-            PrintLine(OutFileNum, S_ATT_VB_NAME & Chr(34) & SourceData.ClassName & Chr(34))
+            PrintLine(OutFileNum, S_ATT_VB_NAME & C_DSQU & SourceData.ClassName & C_DSQU)
         End If
 
         EndL = EP.Parent.EndPoint.Line

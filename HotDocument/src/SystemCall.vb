@@ -75,7 +75,7 @@ Module SystemCall
         On Error Resume Next
 
         ' Shell returns once the process starts and does not wait for it to finish.
-        Shell(CommandStr, 1)
+        Shell(CommandStr, AppWinStyle.NormalFocus)
         If Err.Number <> 0 Then
             sShell = ERR_CODE
             Exit Function

@@ -395,9 +395,9 @@ Module XML
         ' twice. Delegate and Event passes keep every entry.
         For i = 1 To fCount
             'プロパティのときはデータがProp以外は回さない
-            If FuncType = SN_PROPERTY And FuncData(i).Data <> "Prop" Then GoTo GoNext
+            If FuncType = SN_PROPERTY And FuncData(i).Data <> SN_PROP Then GoTo GoNext
             'ファンクション・メソッドのときはデータがPropのものは回さない。
-            If FuncType = SN_FUNCTION And FuncData(i).Data = "Prop" Then GoTo GoNext
+            If FuncType = SN_FUNCTION And FuncData(i).Data = SN_PROP Then GoTo GoNext
 
             subEmt = mkElementAtt(sumEmt, SN_CODE + FuncType, SN_NAME, FuncData(i).Name)
             mkElement(subEmt, "Access", FuncData(i).Access)

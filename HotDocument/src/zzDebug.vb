@@ -321,16 +321,17 @@ Module zzDebug
         FileClose(FileNum)
     End Sub
     ''' <summary>
-    ''' Returns -1 on any open error and 0 on success. PutLog treats any nonzero result as failure.
+    ''' Returns ERR_CODE on any open error and NORMAL_CODE on success. PutLog treats any nonzero
+    ''' result as failure.
     ''' </summary>
     Public Function sOpenAppend(ByVal FileName As String, ByRef FileNum As Short) As Short
         On Error Resume Next
         FileOpen(FileNum, FileName, OpenMode.Append)
         If Err.Number Then
-            sOpenAppend = -1
+            sOpenAppend = ERR_CODE
             Exit Function
         End If
-        sOpenAppend = 0
+        sOpenAppend = NORMAL_CODE
     End Function
     ''' <summary>
     ''' Appends "Name : [Value]" to s for each property and writes "Nothing" for a null value. An

@@ -14,9 +14,9 @@ Imports System.Runtime.InteropServices
     Public Const NORMAL_CODE As Short = 0
     Public Const ERR_CODE As Short = -1
 
-    Public ATTR_NORMAL As FileAttribute = CType(0, FileAttribute)
-    Public ATTR_VOLUME As FileAttribute = CType(8, FileAttribute)
-    Public ATTR_DIRECTORY As FileAttribute = CType(16, FileAttribute)
+    Public ATTR_NORMAL As FileAttribute = FileAttribute.Normal
+    Public ATTR_VOLUME As FileAttribute = FileAttribute.Volume
+    Public ATTR_DIRECTORY As FileAttribute = FileAttribute.Directory
 
     Private LPSZFILENAME As String
 
