@@ -316,7 +316,7 @@ Friend Module Comment
             If ClassData(i).StartLine = Line Then
                 ' IIf evaluates both arguments, so both conversions always run; SingleLine only
                 ' picks which result is kept.
-                XmlComment = CStr(IIf(SingleLine, SetCommentSummary(ClassData(i).DocComment, SingleLine), SetAllXMLComment(ClassData(i).DocComment)))
+                XmlComment = IIf(SingleLine, SetCommentSummary(ClassData(i).DocComment, SingleLine), SetAllXMLComment(ClassData(i).DocComment))
                 Return "[[●○" & _
                         ClassData(i).Data & "○" & _
                         ClassData(i).Access & "○" & _
@@ -407,7 +407,7 @@ Friend Module Comment
         ' CRLF is replaced before bare LF so that a CRLF pair is not turned into two markers.
         DocComment = pStrgSub(DocComment, vbCrLf, "CRLFCODE")
         DocComment = pStrgSub(DocComment, vbLf, "CRLFCODE")
-        DocComment = Trim(pExpandCrLf(DocComment, "CRLFCODE", CType(gTabSize, Short)))
+        DocComment = Trim(pExpandCrLf(DocComment, "CRLFCODE", gTabSize))
         Return "{{●" & DocComment & "}}"
     End Function
 
@@ -420,7 +420,6 @@ Friend Module Comment
     Private Function SetCommentSummary(ByVal DocComment As String, Optional ByVal SingleLine As Boolean = True) As String
         Dim xDoc As XmlDocument = New XmlDocument()
         Dim Tag(1) As TAGINFO
-        Dim sLine As String
 
         ' Unlike SetAllXMLComment, the text is not trimmed first.
         If DocComment = "" Then Return ""
@@ -439,11 +438,9 @@ Friend Module Comment
         Tag(1).TagName = XKEY_SUMMARY
         Tag(1).Initialize()
         If SingleLine Then
-            sLine = pStrICpy(SetTagData(Tag(1), xDoc.DocumentElement), vbCrLf)
-            Return sLine
+            Return pStrICpy(SetTagData(Tag(1), xDoc.DocumentElement), vbCrLf)
         End If
-        sLine = SetTagData(Tag(1), xDoc.DocumentElement, True)
-        Return sLine
+        Return SetTagData(Tag(1), xDoc.DocumentElement, True)
     End Function
 
     ''' <summary>
@@ -523,7 +520,7 @@ Friend Module Comment
         Dim elementList As XmlNodeList
         Dim element As XmlElement
         Dim i, j, k As Integer
-        Dim sIns, sCdVal As String
+        Dim sCdVal As String
         Dim CdLine() As String
 
         ' GetElementsByTagName also finds nested descendants, not only direct children.
@@ -554,7 +551,7 @@ Friend Module Comment
             End If
             If Not pStrArg1LCmp(vbCrLf, sCdVal) Then
                 sCdVal = pStrIrCpy(sCdVal, vbCrLf)
-                sCdVal = CType(IIf(Not pStrArg1LCmp(vbTab, sCdVal), " ", "") + sCdVal, String)
+                sCdVal = IIf(Not pStrArg1LCmp(vbTab, sCdVal), " ", "") + sCdVal
             End If
             If Not pStrArg1LTCmp(vbCrLf, sCdVal) Then
                 sCdVal = pStrIbCpy(sCdVal, vbCrLf)
@@ -564,11 +561,10 @@ Friend Module Comment
                 ' Tabs here expand at a fixed width of 4, not gTabSize.
                 CdLine(k) = pExpand(CdLine(k), 4)
             Next k
-            TagData.InnerText(i) = CType(pStrCArrToString(CdLine, j, vbCrLf), String)
+            TagData.InnerText(i) = pStrCArrToString(CdLine, j, vbCrLf)
         Next i
         ' Only the first matching tag's text is returned; all of them stay in TagData.InnerText.
-        sIns = TagData.InnerText(1)
-        Return sIns
+        Return TagData.InnerText(1)
     End Function
 #End Region
 

@@ -251,27 +251,27 @@ Module HdLib
         mVSVersion = Version
         miVSVersion = Val(mVSVersion)
 
-        If CStr(Version) = "7.00" Or CStr(Version) = "7.10" Then
+        If Version = "7.00" Or Version = "7.10" Then
             mProgTypes.VisualBasicEd = 48
             mProgTypes.VisualCsEd = 49
 
-        ElseIf CStr(Version) = "8.0" Then
+        ElseIf Version = "8.0" Then
             mProgTypes.VisualBasicEd = 53
             mProgTypes.VisualCsEd = 54
-        ElseIf CStr(Version) = "9.0" Then
+        ElseIf Version = "9.0" Then
             mProgTypes.VisualBasicEd = 59
             mProgTypes.VisualCsEd = 60
-        ElseIf CStr(Version) = "10.0" Then
+        ElseIf Version = "10.0" Then
             mProgTypes.VisualBasicEd = 64
             mProgTypes.VisualCsEd = 65
-        ElseIf CStr(Version) = "11.0" Then
+        ElseIf Version = "11.0" Then
             mProgTypes.VisualBasicEd = 69
             mProgTypes.VisualCsEd = 70
-        ElseIf CStr(Version) = "12.0" Then
+        ElseIf Version = "12.0" Then
             mProgTypes.VisualBasicEd = 74
             mProgTypes.VisualCsEd = 75
 
-        ElseIf CStr(Version) = "13.0" Then
+        ElseIf Version = "13.0" Then
             mProgTypes.VisualBasicEd = 79
             mProgTypes.VisualCsEd = 80
         End If

@@ -239,7 +239,7 @@ Module Module1
     ''' with the ETP index are expanded through SetmtProject.
     ''' </summary>
     Private Sub SetnProjectMain(ByVal applicationObject As DTE)
-        Dim i, j As Integer
+        Dim j As Integer
         Dim pProject As Project
 
         mtProjectCount = 0
@@ -320,13 +320,9 @@ Module Module1
         Dim tSelectVbpName(MAX_VBPCOUNT) As String
         Dim tVbpFullName(0 To MAX_VBPCOUNT) As String
         Dim tTargetFileIndex As String
-        Dim tVbpTmpFullName As String
-        Dim Command As CommandBarButton
-        Dim Popup As CommandBarPopup
         Dim i, j As Short
         Dim tVbpCount As Short
         Dim tVbpFileNum As Short
-        Dim k As Integer
 
         mGroupFileName = ""
         ReDim mSelectVBC(MAX_VBPCOUNT)
@@ -393,16 +389,12 @@ Module Module1
 
         Err.Clear()
 
-        tVbpTmpFullName = mGroupFileName
-
         Dim TmpFile As Short
-        Dim tCsFileCount As Short
-        Dim tCsFilePaseCount As Short
         Dim VBOptStr As String
 
         TmpFile = FreeFile()
-        If sOpenOutput(tVbpTmpFullName, TmpFile) <> 0 Then
-            ePutExBoxOK(E_TMPFILEOPEN, tVbpTmpFullName, CStr(Err.Number))
+        If sOpenOutput(mGroupFileName, TmpFile) <> 0 Then
+            ePutExBoxOK(E_TMPFILEOPEN, mGroupFileName, CStr(Err.Number))
             aSelectVbp = False
             Exit Function
         End If
@@ -431,39 +423,25 @@ Module Module1
     ''' single .VBP in the ini.
     ''' </summary>
     Private Function aPutVbpData(ByVal applicationObject As DTE) As Boolean
-        Dim VisualBasicEdName As String
         Dim tNetProjTmpFullName As String
         Dim tVbpTmpFullName As String
         Dim NOTPUTBMPFILE As Integer
-        Dim PutFormData As Short
-        Dim vbdfilelength As Short
         Dim TmpFile As Short
-        Dim tPaseCount As Short
         Dim tBNFFileNum As Short
         Dim tVbpFullName(MAX_VBCOUNT) As String
         Dim tNetProjTmpStr As String
 
-        Dim OutputLine As String
-
-        Dim PathErr As String
-        Dim FullPath As String
         Dim LogBuf As String
-        Dim i, j, k, l As Short
-        Dim tProject As Project
+        Dim j, k As Short
         Dim tProjectFName As String
         Dim ProjectIn As Boolean
         Dim WinForm As Boolean
         Dim winFormWork As Boolean
         Dim FormType As Boolean
         Dim FilePathName As String
-        Dim pState As Boolean
         Dim ProjectSave As Boolean
         Dim objwin3 As Window
-        Dim objwindows As EnvDTE.Windows
         Dim win As EnvDTE.Window
-        Dim FoundWork As Boolean
-        Dim mainWinNum As Integer
-        Dim mainWin(2048) As String
         Dim prjItem As ProjectItem
         Dim BHV As String
 
@@ -721,7 +699,6 @@ NextProjItem:
     ''' reaches UBound - 1 (2047) further items are skipped.
     ''' </summary>
     Private Sub SetSourceFiles(ByVal ProjectItems As ProjectItems)
-        Dim j As Integer
         Dim pProjectItems As ProjectItem
 
         For Each pProjectItems In ProjectItems

@@ -128,12 +128,11 @@ Module PSTRING
     ''' </summary>
     Public Function pIndexL(ByVal TargetStr As String, ByVal Index As String) As Short
         Dim Count As Short
-        Dim i, n As Short
+        Dim i As Short
         For i = 1 To Len(TargetStr) Step Len(Index)
             If Index = pStrGetChr(TargetStr, i, Len(Index)) Then
                 Count = Count + 1
             Else
-                n = Count
                 Exit For
             End If
         Next i
@@ -779,20 +778,18 @@ Module PSTRING
     '   機能説明    :   指定文字から右を切り取る
     '----------------------------------------------------------------------------
     Public Function pStrLrCpy(ByVal TargetStr As String, ByVal Sep As String) As String
-        Dim tBuf2 As Integer
-        Dim tBuf3 As Short
+        Dim SepCount As Integer
 
-        tBuf2 = pIndexL(TargetStr, Sep)
-        If tBuf2 = 0 Then
+        SepCount = pIndexL(TargetStr, Sep)
+        If SepCount = 0 Then
             pStrLrCpy = TargetStr
 
             Exit Function
         End If
 
-        ' Example: "--x" with Sep "-" gives tBuf2=2 and tBuf3=2, so "x" is returned.
-        tBuf3 = tBuf2 * Len(Sep)
-
-        pStrLrCpy = pStrnrCpy(TargetStr, tBuf3)
+        ' Example: "--x" with Sep "-" gives SepCount=2, so 2 characters are cut and "x" is
+        ' returned.
+        pStrLrCpy = pStrnrCpy(TargetStr, SepCount * Len(Sep))
     End Function
 
 

@@ -190,11 +190,8 @@ Module PropToText
         '
         If mCheckExecStat(X_ADDINPUTTEST) <> 0 Then Call TestPut(applicationObject, nProject, VnfFileName)
         '
-        Dim errs(0) As Integer
-
         ' FileClose is given only this file number, so other open files stay open.
-        errs(0) = mOpenFnum
-        FileClose(errs)
+        FileClose(mOpenFnum)
         '
         Return True
         '
@@ -264,7 +261,7 @@ Continue_For:
                 ' "PFX_OutputType" and "2" give "PFX_OutputType2". Whatever iGetLgIniFileNerr
                 ' returns replaces the value, and an empty result makes SetNonLineData drop the
                 ' line.
-                Value = HdLib.iGetLgIniFileNerr(mValueArr(i) & Value): SetIndexToValue = Value
+                SetIndexToValue = HdLib.iGetLgIniFileNerr(mValueArr(i) & Value)
                 Exit Function
             End If
         Next
@@ -336,12 +333,10 @@ Continue_For:
                   & GetProp(nSubItem2.Properties, "FullPath")
             Else
 'Web参照の場合
-                Dim tstr1 As String
                 ' UrlBehavior goes through the same code-to-text table as the project properties.
-                tstr1 = SetIndexToValue("PFX_UrlBehavior", GetProp(nSubItem2.Properties, "UrlBehavior"))
                 s = C_VIN _
                   & GetProp(nSubItem2.Properties, "FileName") & vbTab _
-                  & tstr1 & vbTab _
+                  & SetIndexToValue("PFX_UrlBehavior", GetProp(nSubItem2.Properties, "UrlBehavior")) & vbTab _
                   & GetProp(nSubItem2.Properties, "WebReference") & vbTab _
                   & GetProp(nSubItem2.Properties, "LocalPath") & vbTab _
                   & GetProp(nSubItem2.Properties, "URL") & vbTab _
@@ -391,9 +386,7 @@ Continue_For:
             Next
         Next
         '
-        Dim errs(0) As Integer
-        errs(0) = mWebReferFnum
-        FileClose(errs)
+        FileClose(mWebReferFnum)
         '
         Return m
     End Function

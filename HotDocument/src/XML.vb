@@ -385,7 +385,7 @@ Module XML
         Dim i As Integer
         ' "Property" + "s" would give "Propertys", so the plural of Property is handled
         ' separately.
-        setText = CStr(IIf(FuncType = SN_PROPERTY, SN_PROPERTIES, FuncType + SN_S))
+        setText = IIf(FuncType = SN_PROPERTY, SN_PROPERTIES, FuncType + SN_S)
 
         FuncCode = SN_CODE + setText
         sumEmt = mkElement(CodeElementEmt, FuncCode)
