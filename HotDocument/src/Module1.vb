@@ -425,10 +425,10 @@ Module Module1
     Private Function aPutVbpData(ByVal applicationObject As DTE) As Boolean
         Dim tNetProjTmpFullName As String
         Dim tVbpTmpFullName As String
-        Dim NOTPUTBMPFILE As Integer
+        Dim WebClassFNameCnt As Integer
         Dim TmpFile As Short
         Dim tBNFFileNum As Short
-        Dim tVbpFullName(MAX_VBCOUNT) As String
+        Dim WebClassFName(MAX_VBCOUNT) As String
         Dim tNetProjTmpStr As String
 
         Dim LogBuf As String
@@ -440,10 +440,10 @@ Module Module1
         Dim FormType As Boolean
         Dim FilePathName As String
         Dim ProjectSave As Boolean
-        Dim objwin3 As Window
+        Dim objTaskWin As Window
         Dim win As EnvDTE.Window
         Dim prjItem As ProjectItem
-        Dim BHV As String
+        Dim ClassName As String
 
         For j = 1 To mtProjectCount
             With mtProject(j)
@@ -499,14 +499,14 @@ Module Module1
                     Exit Function
                 End If
 
-                NOTPUTBMPFILE = PropToText.PutWebData(mtProject(j), tVbpFullName)
+                WebClassFNameCnt = PropToText.PutWebData(mtProject(j), WebClassFName)
 
                 If gPutXml = True Then XML.PrintXMLFile(applicationObject, mtProject(j))
 
                 mtSourceFilesCount = 0
                 Call SetSourceFiles(mtProject(j).ProjectItems)
                 For k = 1 To mtSourceFilesCount
-                    BHV = ""
+                    ClassName = ""
                     prjItem = mtSourceFiles(k)
                     FormType = CheckFormType(prjItem, WinForm)
 
@@ -544,7 +544,7 @@ Module Module1
                         Call PutLog("●", LogBuf)
                     End If
 
-                    If SourceToText.SourceToTextMain(prjItem, FormType, BHV, NOTPUTBMPFILE, tVbpFullName) = False Then
+                    If SourceToText.SourceToTextMain(prjItem, FormType, ClassName, WebClassFNameCnt, WebClassFName) = False Then
 
                         Call FileClose(tBNFFileNum)
                         Call FileClose(TmpFile)
@@ -564,8 +564,8 @@ Module Module1
                             ' but no image path.
                             GoTo BMPDOCPUT
                         End If
-                        If aCheckWindowVisible(applicationObject.Windows, objwin3, gTaskWinCaption) = True Then
-                            Call objwin3.Close(vsSaveChanges.vsSaveChangesNo)
+                        If aCheckWindowVisible(applicationObject.Windows, objTaskWin, gTaskWinCaption) = True Then
+                            Call objTaskWin.Close(vsSaveChanges.vsSaveChangesNo)
                             Call sDoEvents()
                         End If
                         If mDisplayModel = vsDisplay.vsDisplayMDI Then
@@ -573,7 +573,7 @@ Module Module1
                             Call sDoEvents()
                         End If
 
-                        FilePathName = mPrjTmpDirName & BHV & "," & pStrFileName(prjItem.Name) & ".BMP"
+                        FilePathName = mPrjTmpDirName & ClassName & "," & pStrFileName(prjItem.Name) & ".BMP"
                         Call iWriteHdIniFile("BMPFILENAME", FilePathName)
                         Call iWriteHdIniFile("DISPLAY_MODEL", mDisplayModel)
                         ' winFormWork is never reset during the run, so once any Windows Form has
@@ -586,7 +586,7 @@ Module Module1
                         PrintLine(tBNFFileNum, FilePathName)
                     End If
 BMPDOCPUT:
-                    PrintProjLine(TmpFile, FormType, BHV, prjItem.Name, prjItem.Document.FullName)
+                    PrintProjLine(TmpFile, FormType, ClassName, prjItem.Name, prjItem.Document.FullName)
 DOCCLOSE:
                     If ProjectIn Then
                         Call prjItem.Document.Close(vsSaveChanges.vsSaveChangesNo)

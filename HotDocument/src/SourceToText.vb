@@ -685,7 +685,7 @@ Module SourceToText
         Dim nData As String
         Dim sData As String
         Dim DocStr As String
-        Dim LF As String
+        Dim AttEndLine As String
 
         Dim OutFileNum As Short
         Dim mClassStr(ARR_MAX) As String
@@ -695,7 +695,7 @@ Module SourceToText
         For i = 1 To SourceData.lCount
             For j = SourceData.ClassData(i).StartLine To SourceData.ClassData(i).EndLine
                 DocStr = ""
-                Data = Comment.SetAttData(j, SourceData, DocStr, LF, False)
+                Data = Comment.SetAttData(j, SourceData, DocStr, AttEndLine, False)
                 If Data = "" Then Continue For
                 nData = SetDevData(Data, SNN_DATA)
 
@@ -921,7 +921,7 @@ Module SourceToText
 
     Public Function SourceToTextMain(ByVal nProjectItems As ProjectItem, ByVal FormType As Boolean, ByRef ClassName As String, ByVal WebClassFNameCnt As Integer, ByVal WebClassFName() As String) As Boolean
         Dim FName As String
-        Dim SeField As EditPoint
+        Dim EP As EditPoint
         Dim cnt As Integer
         Dim FileExt As String
         Dim SourceData As SOURCEINFO
@@ -934,23 +934,23 @@ Module SourceToText
             System.IO.File.Create(mPrjTmpDirName & ClassName + "," & FName & "." & VB.IIf(FormType, FN_FRM, FN_BAS)).Close()
             SourceToTextMain = True
         Else
-            SeField = nProjectItems.Document.Selection.TopPoint.CreateEditPoint()
+            EP = nProjectItems.Document.Selection.TopPoint.CreateEditPoint()
 
             aInitSourceData(SourceData)
             ' A file with no code elements is printed without class data, and ClassName comes back
             ' empty.
             If (nProjectItems.Document.ProjectItem.FileCodeModel.CodeElements.Count = 0) Then
 
-                SourceToTextMain = PrintSource(SeField, FName, SourceData, FormType)
+                SourceToTextMain = PrintSource(EP, FName, SourceData, FormType)
                 ClassName = ""
-                SeField = Nothing
+                EP = Nothing
             Else
                 SetSourceData(nProjectItems.Document.ProjectItem.FileCodeModel.CodeElements, SourceData, ClassName)
 
                 ' This must follow SetSourceData, which fills the class line ranges, and precede
                 ' PrintClassInfo, which writes InheritsStr.
-                SetInheritsData(SourceData, SeField)
-                If (FormType) Or pStriCmp(pStrFileNameIndex(pStrFileBaseName(FName)), "Designer") Then PrintFormInfo(SeField, FName, SourceData)
+                SetInheritsData(SourceData, EP)
+                If (FormType) Or pStriCmp(pStrFileNameIndex(pStrFileBaseName(FName)), "Designer") Then PrintFormInfo(EP, FName, SourceData)
 
                 ' The extension follows the first recorded class or module: MNF for a module, LNF
                 ' otherwise, including when none was recorded. A case-insensitive match in
@@ -964,12 +964,12 @@ Module SourceToText
                 Next
                 PrintClassInfo(FName, SourceData, FileExt)
 
-                SourceToTextMain = PrintSource(SeField, FName, SourceData, FormType)
+                SourceToTextMain = PrintSource(EP, FName, SourceData, FormType)
                 If (gPutXml) Then
                     PrintXMLSourceData(SourceData, nProjectItems.Properties, FormType)
                 End If
 
-                SeField = Nothing
+                EP = Nothing
             End If
         End If
     End Function
@@ -979,7 +979,7 @@ Module SourceToText
         Dim Cnt As Integer
         Dim CmtStr As String
         Dim AddCmt As String
-        Dim LF As String
+        Dim AttEndLine As String
         Dim LCR As String
         Dim COutCmt As Boolean
         Dim CIncCmt As Boolean
@@ -1007,13 +1007,13 @@ Module SourceToText
         COutCmt = False : CIncCmt = False
         For Cnt = 1 To EndL
             CmtStr = ""
-            LF = ""
+            AttEndLine = ""
             IsSkip = False
             nData = EP.GetText(EP.LineLength)
 
             ' Every document line is written once, prefixed by the marker text SetAttData returns
             ' for that line number.
-            LCR = Comment.SetAttData(Cnt, SourceData, CmtStr, LF, True)
+            LCR = Comment.SetAttData(Cnt, SourceData, CmtStr, AttEndLine, True)
             If Not IsProgHotCat() Then
                 nData = SetPrepro(nData)
 
@@ -1068,7 +1068,7 @@ Module SourceToText
             ' AddCmt is cleared only when a line is written, so a comment picked up on a skipped
             ' line goes out with the next written line.
             If Not IsSkip Then
-                PrintLine(OutFileNum, LCR & nData & AddCmt & IIf((Not "" = LF), vbCrLf & LF, ""))
+                PrintLine(OutFileNum, LCR & nData & AddCmt & IIf((Not "" = AttEndLine), vbCrLf & AttEndLine, ""))
                 AddCmt = ""
             End If
 

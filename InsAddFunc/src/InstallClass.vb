@@ -152,11 +152,11 @@ Imports System.Runtime.InteropServices
     End Sub
 
     Private Sub HdReplaceIniFileMsxml()
-        Dim i As String
+        Dim PathName As String
 
-        i = mWinSys32Dir & "\" & "msxml3.dll"
+        PathName = mWinSys32Dir & "\" & "msxml3.dll"
 
-        If sFileAccess(i) <> ATTR_NORMAL Then
+        If sFileAccess(PathName) <> ATTR_NORMAL Then
             iWriteHdIniFile("MAKE_HTML", "False")
             iWriteHdIniFile("MAKE_CHM", "False")
             iWriteHdIniFile("MAKE_MAINXML", "False")
@@ -164,13 +164,13 @@ Imports System.Runtime.InteropServices
     End Sub
 
     Private Sub HdReplaceIniFileChm()
-        Dim i As String
+        Dim PathName As String
 
-        i = Environ("ProgramFiles") & "\" & "HTML Help Workshop\hhc.exe"
+        PathName = Environ("ProgramFiles") & "\" & "HTML Help Workshop\hhc.exe"
 
 
-        If sFileAccess(i) = ATTR_NORMAL Then
-            iWriteHdIniFile("HHC_EXE", i)
+        If sFileAccess(PathName) = ATTR_NORMAL Then
+            iWriteHdIniFile("HHC_EXE", PathName)
         Else
             iWriteHdIniFile("MAKE_CHM", "False")
         End If
